@@ -260,7 +260,7 @@ Partial Public Class CSFACCESS2013
                 _ac2.DoCmd.RunCommand(Microsoft.Office.Interop.Access.AcCommand.acCmdCopy)
                 _ac2.DoCmd.Close(Microsoft.Office.Interop.Access.AcObjectType.acTable, objName, Microsoft.Office.Interop.Access.AcCloseSave.acSavePrompt)
                 _ac2.Visible = False
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac2.DoCmd)
+                If System.Runtime.InteropServices.Marshal.IsComObject(_ac2.DoCmd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac2.DoCmd)
             ElseIf Strtemp.Length = 3 Then
 
             End If
@@ -352,14 +352,14 @@ Partial Public Class CSFACCESS2013
                 rs1.Close()
             End If
             If rs1 IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rs1)
+                If System.Runtime.InteropServices.Marshal.IsComObject(rs1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs1)
                 rs1 = Nothing
             End If
 
             Do
                 If rs2 IsNot Nothing Then
                     rs2.Close()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rs2)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(rs2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs2)
                     rs2 = Nothing
                 Else
                     Exit Do

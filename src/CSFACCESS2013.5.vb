@@ -42,12 +42,12 @@ Partial Public Class CSFACCESS2013
             _Log.WriteLine(ex.ToString)
         Finally
             _rs1.Close()
-            Marshal.ReleaseComObject(_rs1)
+            If Marshal.IsComObject(_rs1) Then Marshal.ReleaseComObject(_rs1)
             _rs1 = Nothing
             ' The loop runs at most once, because _rs2 is set to Nothing inside it.
             While (_rs2 IsNot Nothing)
                 _rs2.Close()
-                Marshal.ReleaseComObject(_rs2)
+                If Marshal.IsComObject(_rs2) Then Marshal.ReleaseComObject(_rs2)
                 _rs2 = Nothing
             End While
         End Try

@@ -152,18 +152,18 @@ Exitfun:
             ' calls would leave live references behind.
             _db1.Close()
             _db2.Close()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_db1)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_db2)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_db1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_db1)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_db2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_db2)
             _ac1.CloseCurrentDatabase()
             _ac2.CloseCurrentDatabase()
             _ac1.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveNone)
             _ac2.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveNone)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac1)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_ac1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac1)
             While _ac1 IsNot Nothing
                 _ac1 = Nothing
             End While
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac2)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_ac2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac2)
             While _ac2 IsNot Nothing
                 _ac2 = Nothing
             End While

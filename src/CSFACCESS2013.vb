@@ -18,8 +18,6 @@ Partial Public Class CSFACCESS2013
     Private _currentFile As String
     Private num, errMsg, thisScore, compare, objType, objName, propertyName, objSub, objSubName As String
     Private _outputStr As String
-    Private _eScore As Integer
-    Private _eType As Integer
     Private _Log As StreamWriter
     Private sFile() As String
     Private sFilecopy() As String

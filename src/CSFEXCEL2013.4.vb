@@ -63,7 +63,7 @@ Partial Public Class CSFEXCEL2013
                 End If
 
                 ' Reached only when exact-match mode finds no equal value.
-                _Log.WriteLine("error" & num & objectStr & "." & propertyName & "=" & V2 & " " & txt(7, "") & "; " & oo)
+                _Log.WriteLine("error" & num & objectStr & "." & propertyName & "=" & V2 & " " & get_txt(7, "") & "; " & oo)
             Return ret
         Catch ex As Exception
             ' A missing property or a property that returns Nothing throws here and scores False.

@@ -4,8 +4,8 @@ Partial Public Class CSFEXCEL2013
 
     ''' <summary>
     ''' Checks the conditional formatting of one cell against o2 and returns True at the first rule
-    ''' that matches. A pass logs utility.txt(8). No match, an unknown selector or any error logs
-    ''' utility.txt(7) and returns False.
+    ''' that matches. A pass logs utility.get_txt(8, ""). No match, an unknown selector or any error logs
+    ''' utility.get_txt(7, "") and returns False.
     ''' </summary>
     Public Function Compare7(ByVal o2 As Object, ByVal o2Range As Object) As Boolean
 
@@ -39,7 +39,7 @@ Partial Public Class CSFEXCEL2013
                                 If oFormatCon.type = XlFormatConditionType.xlExpression Then
                                     pass = Compare71(oFormatCon, o2)
                                     If pass Then
-                                        _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                        _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                         Return pass
                                     End If
                                 End If
@@ -56,7 +56,7 @@ Partial Public Class CSFEXCEL2013
                                 If oFormatCon.type = XlFormatConditionType.xlCellValue Then
                                     pass = Compare71(oFormatCon, o2)
                                     If pass Then
-                                        _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                        _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                         Return pass
                                     End If
                                 End If
@@ -73,7 +73,7 @@ Partial Public Class CSFEXCEL2013
                                 If oFormatConditions(j).type = XlFormatConditionType.xlDatabar Then
                                     pass = Compare71(oFormatConditions(j), o2)
                                     If pass Then
-                                        _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                        _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                         Return pass
                                     End If
                                 End If
@@ -90,7 +90,7 @@ Partial Public Class CSFEXCEL2013
                                     For k As Integer = 1 To oFormatConditions(j).IconSet.Count
                                         pass = Compare71(oFormatConditions(j).IconSet(k), o2)
                                         If pass Then
-                                            _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                            _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                             Return pass
                                         End If
                                     Next
@@ -113,7 +113,7 @@ Partial Public Class CSFEXCEL2013
                                     For k As Integer = 1 To oFormatConditions(j).IconCriteria.Count
                                         pass = Compare71(oFormatConditions(j).IconCriteria(k), o2)
                                         If pass Then
-                                            _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                            _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                             Return pass
                                         End If
                                     Next
@@ -133,7 +133,7 @@ Partial Public Class CSFEXCEL2013
                                     ' compared.
                                     pass = Compare71(oFormatConditions(j), o2)
                                     If pass Then
-                                        _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                        _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                         Return pass
                                     End If
                                 End If
@@ -151,7 +151,7 @@ Partial Public Class CSFEXCEL2013
                                     For Each o3 As Object In oFormatCon.ColorScaleCriteria
                                         pass = Compare71(o3, o2)
                                         If pass Then
-                                            _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                            _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                             Return pass
                                         End If
                                     Next
@@ -169,7 +169,7 @@ Partial Public Class CSFEXCEL2013
                                 If oFormatCon.type = XlFormatConditionType.xlTop10 Then
                                     pass = Compare71(oFormatCon, o2)
                                     If pass Then
-                                        _Log.WriteLine(num & objectStr & ":=" & utility.txt(8))
+                                        _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
                                         Return pass
                                     End If
                                 End If
@@ -183,12 +183,12 @@ Partial Public Class CSFEXCEL2013
 
             ' This is reached when no rule of the asked type matched, or when the selector names
             ' no known kind. pass is always False here.
-            _Log.WriteLine("error" & num & objectStr & ":=" & utility.txt(7))
+            _Log.WriteLine("error" & num & objectStr & ":=" & utility.get_txt(7, ""))
             Return pass
         Catch ex As Exception
             ' COM errors, such as a missing workbook or sheet or a property the rule type lacks,
             ' are logged as a failed check. They are not passed on to the caller.
-            _Log.WriteLine("error" & num & objectStr & ":=" & utility.txt(7))
+            _Log.WriteLine("error" & num & objectStr & ":=" & utility.get_txt(7, ""))
             pass = False
             Return pass
         End Try

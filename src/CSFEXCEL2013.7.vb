@@ -54,7 +54,7 @@ Partial Public Class CSFEXCEL2013
     Public Sub Close()
         Me.closeWorkbook()
         _ex.Quit()
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ex)
+        If System.Runtime.InteropServices.Marshal.IsComObject(_ex) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ex)
 
         GC.Collect()
         GC.WaitForPendingFinalizers()

@@ -103,6 +103,53 @@ Partial Public Class CSFPPT2013
         End Try
     End Function
     ''' <summary>
+    ''' Opens the Word document named by objIndex under _sPptxPath, such as handouts the candidate
+    ''' sent to Word. objType is "kind,part", for example "table,range" or "paragraph,font":
+    ''' _StrScore(6) holds the index of the paragraph, table or shape, and the part is read from it
+    ''' by name. _StrScore(7) holds the property name and _StrScore(8) the expected text.
+    ''' </summary>
+    Public Function Compare13() As Boolean
+        Dim objApp_Word As New Word.Application
+        Try
+            Dim t As String
+            Dim o As Object = objApp_Word.Documents.Open(FileName:=_sPptxPath & "\" & objIndex)
+            If objType.IndexOf(",") > -1 Then
+                Dim dsd() As String = objType.Split(",")
+                Select Case dsd(0)
+                    Case "paragraph"
+                        o = o.Paragraphs(Convert.ToInt32(_StrScore(6).Trim))
+                    Case "table"
+                        o = o.Tables(Convert.ToInt32(_StrScore(6).Trim))
+                    Case "shape"
+                        o = o.Shapes(Convert.ToInt32(_StrScore(6).Trim))
+                End Select
+                If dsd(1) <> "" Then
+                    o = CallByName(o, dsd(1), CallType.Get)
+                End If
+            Else
+                o = Nothing
+            End If
+            If Not (o Is Nothing) Then
+                t = CallByName(o, _StrScore(7).Trim, CallType.Get).ToString
+                If t.Trim = _StrScore(8).Trim Then
+                    Return True
+                Else
+                    _Log.WriteLine(num & "error" & t.Trim & " not equal " & _StrScore(8).Trim)
+                    Return False
+                End If
+            Else
+                _Log.WriteLine(num & "error:not found " & objType)
+                Return False
+            End If
+        Catch ex As Exception
+            _Log.WriteLine(num & " error =>" & ex.Message)
+            Return False
+        Finally
+            objApp_Word.Documents.Close(SaveChanges:=False)
+            objApp_Word.Quit()
+        End Try
+    End Function
+    ''' <summary>
     ''' fileName is a presentation index given as a number string, not a path. This returns the
     ''' first hyperlink on slide objIndex whose display text contains txt, matched case-sensitively.
     ''' A slide index of zero or less gives Nothing.

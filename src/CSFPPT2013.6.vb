@@ -107,7 +107,7 @@ Partial Public Class CSFPPT2013
 
         ' Releases every reference this wrapper holds, and the collection that follows finalizes
         ' any other wrappers, so the PowerPoint process can exit.
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_pt)
+        If System.Runtime.InteropServices.Marshal.IsComObject(_pt) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_pt)
         GC.Collect()
         GC.WaitForPendingFinalizers()
         For i As Integer = 0 To 9999999

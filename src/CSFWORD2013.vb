@@ -680,6 +680,13 @@ Partial Public Class CSFWORD2013
 
         Return tmp
     End Function
+    Public Sub closeDocuments()
+        ' Closing from the highest index down keeps the remaining indexes valid, and nothing is
+        ' saved.
+        For i As Integer = _wd.Documents.Count To 1 Step -1
+            _wd.Documents(i).Close(SaveChanges:=False)
+        Next
+    End Sub
     Public Sub Close()
         Dim i As Integer
         ' Documents are closed and Word quits before the COM object is released. The GC calls and
@@ -687,7 +694,7 @@ Partial Public Class CSFWORD2013
         ' succeed.
         closeDocuments()
         _wd.Quit()
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_wd)
+        If System.Runtime.InteropServices.Marshal.IsComObject(_wd) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_wd)
         GC.Collect()
         GC.WaitForPendingFinalizers()
         i = 0
