@@ -112,7 +112,6 @@ Partial Public Class CSFEXCEL2013
             End If
             Compare9 = False
             _Log.WriteLine(num & "error:must set password.")
-            Compare9 = True
             Exit Function
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)

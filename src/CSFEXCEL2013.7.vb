@@ -39,6 +39,65 @@ Partial Public Class CSFEXCEL2013
         Return shp
     End Function
 
+    ''' <summary>
+    ''' The object a rule compares: sType 1 from the candidate's workbook (_currentFile), sType 2
+    ''' from the decoded answer workbook, named as Compare10 names it. objectStr kinds:
+    ''' "cell..."      index 0 the range at cellAddress, index j its j-th cell. For compare 7,
+    '''                sType 2 gives the answer cell's first conditional format and sets oRange
+    '''                to that cell.
+    ''' "sheet"        the sheet (Compare9's protection).
+    ''' "shape,alt"    the shape whose alternative text holds alt (getShapeObj).
+    ''' "group,n,alt"  the shape in the group at Shapes(n) whose alternative text holds alt.
+    ''' Any other kind is a member of the sheet, such as "Shapes", the collection Compare6 walks.
+    ''' Later parts are read step by step, a name as a member and a number as an item, as in
+    ''' "shape,Sales,Chart,SeriesCollection,1". An index above 0 then picks that item.
+    ''' </summary>
+    Public Function getObject(ByVal sType As Integer, ByVal index As Integer) As Object
+        Dim fileName As String = _currentFile
+        If sType = 2 Then
+            fileName = _currentFile.Replace("xlsx", _tag_file.Substring(_tag_file.Length - 4))
+        End If
+        Dim parts() As String = objectStr.Split(",")
+        Dim sheet As Object = _ex.Workbooks(fileName).Sheets(sheetName)
+        Dim obj As Object
+        Dim steps As Integer = 1
+        If parts(0).StartsWith("cell") Then
+            obj = sheet.Range(cellAddress)
+            If index > 0 Then
+                obj = obj.Cells(index)
+            End If
+            If compare = "7" Then
+                If sType = 2 Then
+                    oRange = obj
+                    obj = obj.FormatConditions(1)
+                End If
+                Return obj
+            End If
+            index = 0
+        ElseIf parts(0) = "sheet" Then
+            obj = sheet
+        ElseIf parts(0) = "shape" Then
+            obj = getShapeObj(fileName, parts(1))
+            steps = 2
+        ElseIf parts(0) = "group" Then
+            obj = getGroupShapeObj(fileName, Convert.ToInt32(parts(1)), parts(2))
+            steps = 3
+        Else
+            obj = CallByName(sheet, parts(0), CallType.Get)
+        End If
+        For i As Integer = steps To parts.Length - 1
+            If IsNumeric(parts(i)) Then
+                obj = obj(Convert.ToInt32(parts(i)))
+            Else
+                obj = CallByName(obj, parts(i), CallType.Get)
+            End If
+        Next
+        If index > 0 Then
+            obj = obj(index)
+        End If
+        Return obj
+    End Function
+
     Public Sub jn()
 
     End Sub

@@ -492,7 +492,7 @@ Partial Public Class CSFEXCEL2013
 
                     ElseIf compare = "9" Then
 
-                        Dim ar As Object = getObject(2, 0)
+                        Dim ar As Object = getObject(1, 0)
                         result2 = Compare9(ar)
 
                     ElseIf compare = "10" Then

@@ -27,3 +27,21 @@ Public Module TestFiles
         Return dt
     End Function
 End Module
+
+''' <summary>An exam on disk: the answer encoded as DecodeAnswer reads it, the candidate's file and the key.</summary>
+Public Class Exam
+    Public ReadOnly Folder As String = TestFiles.NewFolder()
+    Public ReadOnly AnswerFolder As String = Path.Combine(Folder, "ans")
+    Public ReadOnly CandidateFolder As String = Path.Combine(Folder, "cand")
+    Public ReadOnly Key As String = Path.Combine(Folder, "key.anw")
+
+    Public Sub New(ByVal answerName As String, ByVal answerXml As String, ByVal candidateName As String, ByVal candidateXml As String, ByVal ParamArray keyLines() As String)
+        Directory.CreateDirectory(AnswerFolder)
+        Directory.CreateDirectory(CandidateFolder)
+        File.WriteAllBytes(Path.Combine(AnswerFolder, answerName), TestFiles.Encode(Text.Encoding.UTF8.GetBytes(answerXml), 173))
+        If candidateXml IsNot Nothing Then
+            File.WriteAllText(Path.Combine(CandidateFolder, candidateName), candidateXml)
+        End If
+        File.WriteAllLines(Key, {answerName}.Concat(keyLines))
+    End Sub
+End Class

@@ -26,11 +26,21 @@ Namespace Microsoft.Office.Core
 
         ''' <summary>The object for an element: the class its element name stands for, if any.</summary>
         Public Shared Function Wrap(ByVal element As XElement) As OfficeObject
+            If element.AncestorsAndSelf("Workbook").Any() Then
+                Select Case element.Name.LocalName
+                    Case "Sheet"
+                        Return New Interop.Excel.Worksheet(element)
+                    Case "Cell"
+                        Return New Interop.Excel.Range(New List(Of XElement) From {element})
+                    Case "Shape"
+                        Return New Interop.Excel.Shape(element)
+                    Case "FormatConditions"
+                        Return New Interop.Excel.FormatConditions(element)
+                End Select
+            End If
             Select Case element.Name.LocalName
                 Case "Workbook", "Document", "Presentation"
                     Return New OfficeDocument(element)
-                Case "FormatConditions"
-                    Return New Interop.Excel.FormatConditions(element)
                 Case Else
                     Return New OfficeObject(element)
             End Select
@@ -89,6 +99,13 @@ Namespace Microsoft.Office.Core
             Dim c = Child(name)
             If a IsNot Nothing Then
                 result = Typed(a.Value)
+            ElseIf c IsNot Nothing AndAlso CStr(c.Attribute("Array")) = "True" Then
+                ' An array as Office hands it over: indexed from 1.
+                Dim values = Array.CreateInstance(GetType(Object), New Integer() {c.Elements().Count()}, New Integer() {1})
+                For i As Integer = 1 To values.Length
+                    values.SetValue(Unwrap(Wrap(c.Elements()(i - 1))), i)
+                Next
+                result = values
             ElseIf c IsNot Nothing Then
                 result = Wrap(c)
             ElseIf String.Equals(name, "Count", StringComparison.OrdinalIgnoreCase) Then
