@@ -70,22 +70,15 @@ Namespace Microsoft.Office.Core
             Return If(a Is Nothing, Nothing, Typed(a.Value))
         End Function
 
-        ''' <summary>The index of the first item: 1, as in Office's collections.</summary>
-        Protected Overridable ReadOnly Property FirstIndex As Integer
-            Get
-                Return 1
-            End Get
-        End Property
-
-        ''' <summary>An item by its index or by its Name attribute; throws when there is none.</summary>
-        Public Overridable Function GetItem(ByVal index As Object) As Object
+        ''' <summary>An item by its 1-based index or by its Name attribute; throws when there is none.</summary>
+        Public Function GetItem(ByVal index As Object) As Object
             Dim items = Xml.Elements().ToList()
             If TypeOf index Is String Then
                 Dim found = items.FirstOrDefault(Function(e) String.Equals(CStr(e.Attribute("Name")), CStr(index), StringComparison.OrdinalIgnoreCase))
                 If found Is Nothing Then Throw New ArgumentException("The item " & CStr(index) & " was not found in " & Xml.Name.LocalName & ".")
                 Return Wrap(found)
             End If
-            Dim n As Integer = Conversions.ToInteger(index) - FirstIndex
+            Dim n As Integer = Conversions.ToInteger(index) - 1
             If n < 0 Or n >= items.Count Then Throw New IndexOutOfRangeException("The index " & CStr(index) & " is out of " & Xml.Name.LocalName & ".")
             Return Wrap(items(n))
         End Function
@@ -157,18 +150,12 @@ Namespace Microsoft.Office.Core
             Return True
         End Function
 
-        ''' <summary>Operators work on the default value, as with COM's default member.</summary>
+        ''' <summary>= and &lt;&gt; compare the default value, as with COM's default member.</summary>
         Public Overrides Function TryBinaryOperation(ByVal binder As BinaryOperationBinder, ByVal arg As Object, ByRef result As Object) As Boolean
             Dim l As Object = DefaultValue(), r As Object = Unwrap(arg)
             Select Case binder.Operation
                 Case Linq.Expressions.ExpressionType.Equal : result = Operators.CompareObjectEqual(l, r, False)
                 Case Linq.Expressions.ExpressionType.NotEqual : result = Operators.CompareObjectNotEqual(l, r, False)
-                Case Linq.Expressions.ExpressionType.LessThan : result = Operators.CompareObjectLess(l, r, False)
-                Case Linq.Expressions.ExpressionType.LessThanOrEqual : result = Operators.CompareObjectLessEqual(l, r, False)
-                Case Linq.Expressions.ExpressionType.GreaterThan : result = Operators.CompareObjectGreater(l, r, False)
-                Case Linq.Expressions.ExpressionType.GreaterThanOrEqual : result = Operators.CompareObjectGreaterEqual(l, r, False)
-                Case Linq.Expressions.ExpressionType.Add : result = Operators.AddObject(l, r)
-                Case Linq.Expressions.ExpressionType.Subtract : result = Operators.SubtractObject(l, r)
                 Case Else : Return False
             End Select
             Return True
@@ -179,7 +166,7 @@ Namespace Microsoft.Office.Core
             Return If(o Is Nothing, value, o.DefaultValue())
         End Function
 
-        Public Overridable Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Xml.Elements().Select(Function(e) Wrap(e)).ToList().GetEnumerator()
         End Function
 
