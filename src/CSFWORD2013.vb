@@ -166,6 +166,231 @@ Partial Public Class CSFWORD2013
         Next
     End Sub
 
+    ''' <summary>
+    ''' Opens the decoded key documents and the candidate's documents, then grades each rule of the
+    ''' answer key in file order.
+    ''' </summary>
+    Public Sub execScore()
+        StartWord12()
+        DecodeOpenFile()
+        Dim s As String
+        Dim sr As New System.IO.StreamReader(_ansFile)
+        Dim anw1 As BELVIFEN_rsa.anw
+        Dim counter As Integer = 0
+
+        _Log = New System.IO.StreamWriter(AppPath & "\" & utility.log_DebugLog, True)
+        _Log.WriteLine("本次評分題號：WORD 2013 第 " & examin_number & "  題")
+        _Log.WriteLine("評分日期:" & Date.Today.ToString("yyyy/MM/dd"))
+        sFile = _sDocxFile.Split(",")
+        sFilecopy = _sDocxFile.Split(",")
+
+        Dim icurrent As Integer = -1
+        For i As Integer = 0 To sFile.Length - 1
+            If System.IO.File.Exists(_sDocxPath & "\" & sFile(i)) Then
+                ' Compare4 reads the ".abcd" copy, and Close deletes it.
+                sFilecopy(i) = sFilecopy(i).Substring(0, sFilecopy(i).LastIndexOf(".")) & ".abcd"
+                icurrent = utility.set_data("開啟學生做答檔", "開啟中", 0, True, msg_dt)
+                System.IO.File.Copy(_sDocxPath & "\" & sFile(i), _sDocxPath & "\" & sFilecopy(i), True)
+                _wd.Documents.Open(FileName:=_sDocxPath & "\" & sFile(i))
+                utility.set_data("開啟學生做答檔", "開啟成功", icurrent, False, msg_dt)
+            Else
+                utility.set_data("開啟學生做答檔", "開啟失敗", icurrent, False, msg_dt)
+                _outputStr = utility.get_txt(2, sFile(i))
+                sr.Close()
+                _Log.Close()
+                Exit Sub
+            End If
+        Next
+        ' Compare4 joins file names to the candidate's folder with no separator.
+        If Not _sDocxPath.EndsWith("\") Then
+            _sDocxPath += "\"
+        End If
+
+        anw1 = New BELVIFEN_rsa.anw
+        anw1.SrcFile = _ansFile
+        If Not progress Is Nothing Then
+            progress.Maximum = utility.GetTotalLines(_ansFile)
+            progress.Value = 0
+        End If
+        Do
+            s = sr.ReadLine()
+            counter += 1
+            If Not progress Is Nothing Then
+                progress.Value = counter
+            End If
+            If s Is Nothing Or s = "" Then
+                Exit Do
+            End If
+            Dim result As String = anw1.get_ans_data(counter)
+            If result Is Nothing OrElse result = "" Then
+                Exit Do
+            End If
+            counter = counter + anw1.lines
+
+            If result.IndexOf("|") > -1 Then
+                ' Field layout: 0 error code, 1 item number, 2 points, 3 compare kind, 4 objGet,
+                ' 5 objType, 6 objData, 7 propertyName, 8 the index that getCharacter and getCell
+                ' read ("3" or a range "3-5") or the value Compare3 expects with "x", or
+                ' Information's type for kind 7. From 9 on: kind 2's tolerance, kind 3's mode ("",
+                ' "var" or "x"), kind 4's image file, kind 13's password, kind 15's text with its
+                ' style in 10; a cell rule's nested table index in 10. When several files are
+                ' graded, the last field names the candidate's file.
+                _StrScore = result.Split("|")
+                errMsg = utility.get_err_txt(_StrScore(0))
+                errMsg = errMsg.Replace("<1>", _StrScore(5))
+                errMsg = errMsg.Replace("<2>", _StrScore(7))
+
+                icurrent = utility.set_data("評分" & num, "評分中", 0, True, msg_dt)
+                num = "第" & _StrScore(1).Trim & "題:"
+                thisScore = _StrScore(2).Trim
+                compare = _StrScore(3).Trim
+                objGet = _StrScore(4).Trim
+                objType = _StrScore(5).Trim
+                objData = _StrScore(6).Trim
+                propertyName = getPropertyName(_StrScore(7).Trim)
+                If _fileCount > 1 Then
+                    _currentFile = _StrScore(_StrScore.Length - 1).Trim
+                End If
+
+                ' An error text that starts with an apostrophe marks an item that is not graded.
+                If errMsg.Substring(0, 1) <> "'" Then
+                    Dim result2 As Boolean
+                    ' getCharacter and getCell walk an "m-n" index range one index per round;
+                    ' the rule is repeated until the walk ends or a compare fails. They step
+                    ' the walk themselves on the candidate's call for wpa01.docx, getCell also
+                    ' for wpa02.docx; for any other file it is stepped here.
+                    Dim selfStep As Boolean = _currentFile.ToLower = "wpa01.docx" Or (_currentFile.ToLower = "wpa02.docx" And objType.StartsWith("cell"))
+                    _tmp_index = -1
+                    Do
+                        Dim o1 As Object = Nothing
+                        Dim o2 As Object = Nothing
+                        ' Kind 4 compares files, every other kind objects.
+                        If compare <> "4" Then
+                            Dim walked As Integer = _tmp_index
+                            o2 = getObject(2)
+                            ' Where the candidate's call ends the walk, the key's call reads the
+                            ' same index and ends it again.
+                            If _tmp_index = -1 And walked <> -1 Then
+                                _tmp_index = walked
+                            End If
+                            o1 = getObject(1)
+                        End If
+                        Select Case compare
+                            Case "1"
+                                result2 = Compare1(o1, o2)
+                            Case "2"
+                                result2 = Compare2(o1, o2, Convert.ToDouble(_StrScore(9)))
+                            Case "3"
+                                result2 = Compare3(o2, o1, If(_StrScore.Length > 9, _StrScore(9).Trim, ""))
+                            Case "4"
+                                result2 = Compare4(_currentFile, _StrScore(9).Trim)
+                            Case "7"
+                                result2 = Compare7(o1, o2, Convert.ToInt32(_StrScore(8)))
+                            Case "9"
+                                result2 = Compare9(o1, o2)
+                            Case "10"
+                                result2 = Compare10(o2)
+                            Case "12"
+                                result2 = Compare12(o1, o2)
+                            Case "13"
+                                result2 = Compare13(o2, _StrScore(9).Trim)
+                            Case "14"
+                                result2 = Compare14(o1, o2)
+                            Case "15"
+                                result2 = compare15(o2, _StrScore(9).Trim, _StrScore(10).Trim)
+                        End Select
+                        _go_next = result2 And _tmp_index <> -1
+                        If _go_next And Not selfStep Then
+                            _tmp_index += 1
+                        End If
+                    Loop While _go_next
+
+                    utility.set_data("評分第" & num & "題", "評分完成", icurrent, False, msg_dt)
+                    addScoreHistory(num, result2.ToString)
+                    _eScore += Convert.ToInt32(thisScore)
+                    Dim boolFlag As Boolean = False
+                    ' A positive-point item earns its points only if every zero-point item
+                    ' directly before it passed.
+                    If result2 And Convert.ToInt32(thisScore) > 0 Then
+                        boolFlag = True
+                        For i As Integer = _ScoreHistory.Length - 2 To 0 Step -1
+                            Dim emptyAry() As String = _ScoreHistory(i).Split(",")
+                            If emptyAry(2) = "0" Then
+                                If emptyAry(1).ToLower() = "false" Then
+                                    boolFlag = False
+                                    Exit For
+                                End If
+                            Else
+                                Exit For
+                            End If
+                        Next
+                    End If
+                    If boolFlag Then
+                        _Score += Convert.ToInt32(thisScore)
+                        _outputStr = _outputStr & num & utility.get_txt(6, thisScore) & vbCrLf
+                    ElseIf Convert.ToInt32(thisScore) > 0 Then
+                        _outputStr = _outputStr & num & errMsg & vbCrLf
+                    End If
+                End If
+            End If
+        Loop Until s Is Nothing
+
+        sr.Close()
+        _Log.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The object a rule compares: sType 1 from the key's document (opened by DecodeOpenFile),
+    ''' 2 from the candidate's (opened after it). objType's first part is the kind:
+    ''' "document"      the document
+    ''' "paragraph"     Paragraphs(objData)
+    ''' "character"     a character of Paragraphs(objData), through getCharacter (field 8)
+    ''' "table"         Tables(objData)
+    ''' "cell"          a cell of Tables(objData), through getCell (field 8; a nested table in 10)
+    ''' "shape"         the shape whose alternative text is objData, through getHShape
+    ''' any other kind  the document's member of that name, such as "Styles" or "Fields"
+    ''' Later parts name the part a rule compares and are read step by step, a name as a member
+    ''' and a number as an item, as in "paragraph,Range,Font" or "table,Rows,1".
+    ''' </summary>
+    Public Function getObject(ByVal sType As Integer) As Object
+        Dim fileIndex As Integer = Array.IndexOf(_sDocxFile.Split(","), _currentFile) + 1
+        If sType = 2 Then
+            fileIndex += _fileCount
+        End If
+        Dim doc As Object = _wd.Documents(fileIndex)
+        Dim fileName As String = doc.Name
+        Dim parts() As String = objType.Split(",")
+        Dim obj As Object
+        Select Case parts(0)
+            Case "document"
+                obj = doc
+            Case "paragraph"
+                obj = doc.Paragraphs(Convert.ToInt32(objData))
+            Case "character"
+                obj = getCharacter(fileName, doc.Paragraphs(Convert.ToInt32(objData)))
+            Case "table"
+                obj = doc.Tables(Convert.ToInt32(objData))
+            Case "cell"
+                Dim inTable As Integer = -1
+                If _StrScore.Length > 10 AndAlso IsNumeric(_StrScore(10)) Then
+                    inTable = Convert.ToInt32(_StrScore(10))
+                End If
+                obj = getCell(fileName, doc.Tables(Convert.ToInt32(objData)), 0, inTable, _StrScore(8).Trim)
+            Case "shape"
+                obj = getHShape(doc, objData)
+            Case Else
+                obj = CallByName(doc, parts(0), CallType.Get)
+        End Select
+        For i As Integer = 1 To parts.Length - 1
+            If IsNumeric(parts(i)) Then
+                obj = obj(Convert.ToInt32(parts(i)))
+            Else
+                obj = CallByName(obj, parts(i), CallType.Get)
+            End If
+        Next
+        Return obj
+    End Function
+
     Public Function Compare2(ByVal o1 As Object, ByVal o2 As Object, ByVal diss As Double) As Boolean
         Dim dResult As Double
         Dim dValue1, dValue2 As String

@@ -47,7 +47,7 @@ Public Class MainForm
             CallByName(grader, "s" & ext & "File", CallType.Let, Arguments(4))
             grader.ansFile = Arguments(5)
             grader.AppPath = Application.StartupPath
-            grader.AnsPath = Arguments(1)
+            grader.AnsPath = Arguments(1) & "\"
             grader.examin_number = If(Arguments.Length > 6, Arguments(6), "")
             grader.progress = progress
             grader.msg_dt = msg_dt

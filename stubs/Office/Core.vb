@@ -38,8 +38,16 @@ Namespace Microsoft.Office.Core
                         Return New Interop.Excel.FormatConditions(element)
                 End Select
             End If
+            If element.AncestorsAndSelf("Document").Any() Then
+                Select Case element.Name.LocalName
+                    Case "Document"
+                        Return New Interop.Word.DocumentClass(element)
+                    Case "Range"
+                        Return New Interop.Word.Range(element)
+                End Select
+            End If
             Select Case element.Name.LocalName
-                Case "Workbook", "Document", "Presentation"
+                Case "Workbook", "Presentation"
                     Return New OfficeDocument(element)
                 Case Else
                     Return New OfficeObject(element)
@@ -70,7 +78,10 @@ Namespace Microsoft.Office.Core
             Return If(a Is Nothing, Nothing, Typed(a.Value))
         End Function
 
-        ''' <summary>An item by its 1-based index or by its Name attribute; throws when there is none.</summary>
+        ''' <summary>
+        ''' An item by its Index attribute, its 1-based place or its Name attribute; throws when
+        ''' there is none.
+        ''' </summary>
         Public Function GetItem(ByVal index As Object) As Object
             Dim items = Xml.Elements().ToList()
             If TypeOf index Is String Then
@@ -78,6 +89,8 @@ Namespace Microsoft.Office.Core
                 If found Is Nothing Then Throw New ArgumentException("The item " & CStr(index) & " was not found in " & Xml.Name.LocalName & ".")
                 Return Wrap(found)
             End If
+            Dim byIndex = items.FirstOrDefault(Function(e) CStr(e.Attribute("Index")) = CStr(index))
+            If byIndex IsNot Nothing Then Return Wrap(byIndex)
             Dim n As Integer = Conversions.ToInteger(index) - 1
             If n < 0 Or n >= items.Count Then Throw New IndexOutOfRangeException("The index " & CStr(index) & " is out of " & Xml.Name.LocalName & ".")
             Return Wrap(items(n))
