@@ -362,6 +362,86 @@ Partial Public Class CSFPPT2013
         rdr.Close()
     End Sub
     ''' <summary>
+    ''' The object a rule compares, from presentation fileIndex (as get_ppt_index gives it).
+    ''' objType's first part is the kind, and picks the lookup by objIndex (the slide, or a
+    ''' master: 0 title, -1 slide master, -2 the layout named by the last field, -3 handout, -4
+    ''' notes) and objData:
+    ''' "presentation"  the presentation
+    ''' "slide"         slide objIndex, selected in the presentation's window
+    ''' "shape", "alternative_shape"  by alternative text (getShapeObj)
+    ''' "shapename"     by name (getShapeObjbyName)        "autoshape"  by AutoShapeType (getAShapeObj)
+    ''' "text"          by text it holds (getTextObj)       "text1"      by its whole text (getTextObj1)
+    ''' "note"          a notes page shape by its text (getNoteTextObj)
+    ''' "groupshape"    a group item by alternative text (getShape_from_group)
+    ''' "grouptext"     a group item by its text, objData "group name^text" in the named group
+    '''                 only (getTextObj_from_group)
+    ''' "mastershape"   a master shape by alternative text (getMasterShapeObj)
+    ''' "mastertext"    a master shape by its text (getMasterTextObj)
+    ''' "hyperlink"     by the text it displays (getHyperlinkObj)
+    ''' "chart"         by its shape's name, or "1" for the first (getChart)
+    ''' "table"         by "columns,rows,top-left text" (getTable)
+    ''' "effect", "timing"  the objData^n-th main-sequence effect, or its Timing, of the shape whose
+    '''                 alternative text is objData (getMainSequence)
+    ''' Later parts name the part a rule compares and are read step by step, a name as a member
+    ''' and a number as an item, as in "shape,TextFrame,TextRange,Font". What is not found is
+    ''' Nothing.
+    ''' </summary>
+    Public Function getObject(ByVal fileIndex As Integer) As Object
+        Dim parts() As String = objType.Split(",")
+        Dim obj As Object = Nothing
+        Dim sIndex As Integer = Convert.ToInt32(objIndex)
+        Select Case parts(0)
+            Case "presentation"
+                obj = _pt.Presentations(fileIndex)
+            Case "slide"
+                select_object(fileIndex, Nothing)
+                obj = _pt.Presentations(fileIndex).Slides(sIndex)
+            Case "shape", "alternative_shape"
+                obj = getShapeObj(fileIndex, objData)
+            Case "shapename"
+                obj = getShapeObjbyName(fileIndex, objData)
+            Case "autoshape"
+                obj = getAShapeObj(fileIndex, objData)
+            Case "text"
+                obj = getTextObj(fileIndex, sIndex, objData)
+            Case "text1"
+                obj = getTextObj1(fileIndex, sIndex, objData)
+            Case "note"
+                obj = getNoteTextObj(fileIndex, sIndex, objData)
+            Case "groupshape"
+                obj = getShape_from_group(fileIndex, sIndex, objData)
+            Case "grouptext"
+                If objData.IndexOf("^") > -1 Then
+                    obj = getTextObj_from_group(fileIndex, sIndex, objData.Split("^")(1), objData.Split("^")(0))
+                Else
+                    obj = getTextObj_from_group(fileIndex, sIndex, objData)
+                End If
+            Case "mastershape"
+                obj = getMasterShapeObj(fileIndex, objData, sIndex)
+            Case "mastertext"
+                obj = getMasterTextObj(fileIndex, sIndex, objData)
+            Case "hyperlink"
+                obj = getHyperlinkObj(fileIndex, objData)
+            Case "chart"
+                obj = getChart(fileIndex, objData)
+            Case "table"
+                obj = getTable(fileIndex, objData)
+            Case "effect", "timing"
+                Dim effectOf() As String = objData.Split("^")
+                obj = getMainSequence(fileIndex, sIndex, getShapeObj(fileIndex, effectOf(0)), If(parts(0) = "effect", 0, 1), Convert.ToInt32(effectOf(1)))
+        End Select
+        For i As Integer = 1 To parts.Length - 1
+            If obj Is Nothing Then
+                Exit For
+            ElseIf IsNumeric(parts(i)) Then
+                obj = obj(Convert.ToInt32(parts(i)))
+            Else
+                obj = CallByName(obj, parts(i), CallType.Get)
+            End If
+        Next
+        Return obj
+    End Function
+    ''' <summary>
     ''' With exactly two presentations the index passes through unchanged. Otherwise 1→1, 2→3, 3→2
     ''' and 4→4, and any other value returns 0.
     ''' </summary>

@@ -46,8 +46,18 @@ Namespace Microsoft.Office.Core
                         Return New Interop.Word.Range(element)
                 End Select
             End If
+            If element.AncestorsAndSelf("Presentation").Any() Then
+                Select Case element.Name.LocalName
+                    Case "Presentation"
+                        Return New Interop.PowerPoint.Presentation(element)
+                    Case "Slide"
+                        Return New Interop.PowerPoint.Slide(element)
+                    Case "Table"
+                        Return New Interop.PowerPoint.Table(element)
+                End Select
+            End If
             Select Case element.Name.LocalName
-                Case "Workbook", "Presentation"
+                Case "Workbook"
                     Return New OfficeDocument(element)
                 Case Else
                     Return New OfficeObject(element)
