@@ -46,6 +46,11 @@ Namespace Microsoft.Office.Core
                         Return New Interop.Word.Range(element)
                 End Select
             End If
+            If element.AncestorsAndSelf("Database").Any() Then
+                If element.Name.LocalName = "QueryDef" Then Return New Interop.Access.Dao.QueryDef(element)
+                If CStr(element.Attribute("ControlType")) = "104" Then Return New Interop.Access.CommandButton(element)
+                Return New Interop.Access.AccessObject(element)
+            End If
             If element.AncestorsAndSelf("Presentation").Any() Then
                 Select Case element.Name.LocalName
                     Case "Presentation"
@@ -88,9 +93,16 @@ Namespace Microsoft.Office.Core
             Return If(a Is Nothing, Nothing, Typed(a.Value))
         End Function
 
+        ''' <summary>The place of the first item: 1, as in Office's collections.</summary>
+        Protected Overridable ReadOnly Property FirstIndex As Integer
+            Get
+                Return 1
+            End Get
+        End Property
+
         ''' <summary>
-        ''' An item by its Index attribute, its 1-based place or its Name attribute; throws when
-        ''' there is none.
+        ''' An item by its Index attribute, its place from FirstIndex or its Name attribute; throws
+        ''' when there is none.
         ''' </summary>
         Public Function GetItem(ByVal index As Object) As Object
             Dim items = Xml.Elements().ToList()
@@ -101,7 +113,7 @@ Namespace Microsoft.Office.Core
             End If
             Dim byIndex = items.FirstOrDefault(Function(e) CStr(e.Attribute("Index")) = CStr(index))
             If byIndex IsNot Nothing Then Return Wrap(byIndex)
-            Dim n As Integer = Conversions.ToInteger(index) - 1
+            Dim n As Integer = Conversions.ToInteger(index) - FirstIndex
             If n < 0 Or n >= items.Count Then Throw New IndexOutOfRangeException("The index " & CStr(index) & " is out of " & Xml.Name.LocalName & ".")
             Return Wrap(items(n))
         End Function
@@ -165,6 +177,13 @@ Namespace Microsoft.Office.Core
 
         Public Overrides Function TryGetIndex(ByVal binder As GetIndexBinder, ByVal indexes() As Object, ByRef result As Object) As Boolean
             result = GetItem(indexes(0))
+            Return True
+        End Function
+
+        ''' <summary>obj.Member(i) = value sets the Value of item i.</summary>
+        Public Overrides Function TrySetIndex(ByVal binder As SetIndexBinder, ByVal indexes() As Object, ByVal value As Object) As Boolean
+            Dim item As OfficeObject = CType(GetItem(indexes(0)), OfficeObject)
+            item.Xml.SetAttributeValue("Value", Convert.ToString(Unwrap(value), CultureInfo.InvariantCulture))
             Return True
         End Function
 
