@@ -85,13 +85,7 @@ Partial Public Class CSFEXCEL2013
         Else
             obj = CallByName(sheet, parts(0), CallType.Get)
         End If
-        For i As Integer = steps To parts.Length - 1
-            If IsNumeric(parts(i)) Then
-                obj = obj(Convert.ToInt32(parts(i)))
-            Else
-                obj = CallByName(obj, parts(i), CallType.Get)
-            End If
-        Next
+        obj = utility.get_path_obj(obj, parts, steps)
         If index > 0 Then
             obj = obj(index)
         End If

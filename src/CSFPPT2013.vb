@@ -430,16 +430,7 @@ Partial Public Class CSFPPT2013
                 Dim effectOf() As String = objData.Split("^")
                 obj = getMainSequence(fileIndex, sIndex, getShapeObj(fileIndex, effectOf(0)), If(parts(0) = "effect", 0, 1), Convert.ToInt32(effectOf(1)))
         End Select
-        For i As Integer = 1 To parts.Length - 1
-            If obj Is Nothing Then
-                Exit For
-            ElseIf IsNumeric(parts(i)) Then
-                obj = obj(Convert.ToInt32(parts(i)))
-            Else
-                obj = CallByName(obj, parts(i), CallType.Get)
-            End If
-        Next
-        Return obj
+        Return get_path_obj(obj, parts, 1)
     End Function
     ''' <summary>
     ''' With exactly two presentations the index passes through unchanged. Otherwise 1→1, 2→3, 3→2

@@ -381,14 +381,7 @@ Partial Public Class CSFWORD2013
             Case Else
                 obj = CallByName(doc, parts(0), CallType.Get)
         End Select
-        For i As Integer = 1 To parts.Length - 1
-            If IsNumeric(parts(i)) Then
-                obj = obj(Convert.ToInt32(parts(i)))
-            Else
-                obj = CallByName(obj, parts(i), CallType.Get)
-            End If
-        Next
-        Return obj
+        Return utility.get_path_obj(obj, parts, 1)
     End Function
 
     Public Function Compare2(ByVal o1 As Object, ByVal o2 As Object, ByVal diss As Double) As Boolean

@@ -290,6 +290,24 @@ Class utility
         Return oStr
     End Function
     ''' <summary>
+    ''' Reads parts(start) onward from obj step by step, a number as an item and a name as a
+    ''' member, and stops at Nothing. For example, "shape,TextFrame,TextRange" from 1 reads
+    ''' obj.TextFrame.TextRange.
+    ''' </summary>
+    Public Shared Function get_path_obj(ByVal obj As Object, ByVal parts() As String, ByVal start As Integer) As Object
+        For i As Integer = start To parts.Length - 1
+            If obj Is Nothing Then
+                Exit For
+            ElseIf IsNumeric(parts(i)) Then
+                obj = obj(Convert.ToInt32(parts(i)))
+            Else
+                obj = CallByName(obj, parts(i), CallType.Get)
+            End If
+        Next
+        Return obj
+    End Function
+
+    ''' <summary>
     ''' Appends to the log in the startup folder using the system ANSI encoding. Only the date is
     ''' recorded, not the time.
     ''' </summary>

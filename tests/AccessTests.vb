@@ -48,11 +48,6 @@ Public Class AccessTests
         Return grader
     End Function
 
-    Private Shared Function Failed(ByVal grader As CSFACCESS2013) As String
-        Return String.Join(",", grader.outputStr.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).
-            Where(Function(l) l.StartsWith("第") And Not l.Contains("得5分")).Select(Function(l) l.Substring(1, l.IndexOf("題") - 1)))
-    End Function
-
     <Fact>
     Public Sub An_exam_grades_to_its_score_and_feedback_and_Close_removes_its_copies()
         Dim exam As New Exam("shop.accd_", Answer, "shop.accdb", Candidate,
@@ -100,7 +95,7 @@ Public Class AccessTests
                            "1|11|5|1|7|0|X|x|Table",
                            "1|12|5|1|1|Customers|field|Phone|Size|No",
                            "1|13|5|1|1|Customers|field|City|Size|No")
-        Assert.Equal("2,5,7,9,13", Failed(grader))
+        Assert.Equal("2,5,7,9,13", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>
@@ -116,7 +111,7 @@ Public Class AccessTests
                            "1|9|5|13|5|CustReport|X|x|Caption|customer,list",
                            "1|10|5|23|3|ByCity|X|Taipei|RecordCount",
                            "1|11|5|23|3|ByCity|X|null|RecordCount")
-        Assert.Equal("2,3,5,7,9", Failed(grader))
+        Assert.Equal("2,3,5,7,9", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>
@@ -124,6 +119,6 @@ Public Class AccessTests
         Dim grader = Grade("1|1|5|5|4|CustForm|combobox,0|name,cbocity|0,textbox,0,name,txtcity",
                            "1|2|5|5|4|CustForm|combobox,0|name,cbocity|0,textbox,0,name,txtzone",
                            "1|3|5|19|4|CustForm|btn,0|name,cmdopen|OrderForm|1")
-        Assert.Equal("2,3", Failed(grader))
+        Assert.Equal("2,3", TestFiles.Failed(grader.outputStr))
     End Sub
 End Class

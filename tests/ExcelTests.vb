@@ -59,12 +59,6 @@ Public Class ExcelTests
         Assert.False(File.Exists(Path.Combine(exam.CandidateFolder, "book.abcd")))
     End Sub
 
-    ''' <summary>The item numbers that earned no points, from outputStr.</summary>
-    Private Shared Function Failed(ByVal grader As CSFEXCEL2013) As String
-        Return String.Join(",", grader.outputStr.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).
-            Where(Function(l) Not l.Contains("得5分")).Select(Function(l) l.Substring(1, l.IndexOf("題") - 1)))
-    End Function
-
     <Fact>
     Public Sub A_failed_zero_point_item_withholds_the_next_points_and_apostrophe_items_are_skipped()
         Dim grader = Grade(New Exam("book.xls_", Answer, "book.xlsx", Candidate,
@@ -95,7 +89,7 @@ Public Class ExcelTests
             "1|5|5|2|1|S1|A1|cell|Text|x^q|Not",
             "1|6|5|2|1|S1|A1|cell|Text|q^to|Not",
             "1|7|5|2|1|S1|A1|cell|Text|tot|compare_origion"))
-        Assert.Equal("1,4,6,7", Failed(grader))
+        Assert.Equal("1,4,6,7", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>
@@ -130,6 +124,6 @@ Public Class ExcelTests
             "1|27|5|14|1|S1|x|shape,sales,Chart|x",
             "1|28|5|14|1|S1|x|shape,arrow|x",
             "1|29|5|9|1|S2|x|sheet|x|pw"))
-        Assert.Equal("2,4,6,8,10,12,14,16,18,20,22,24,26,28,29", Failed(grader))
+        Assert.Equal("2,4,6,8,10,12,14,16,18,20,22,24,26,28,29", TestFiles.Failed(grader.outputStr))
     End Sub
 End Class

@@ -34,11 +34,6 @@ Public Class PowerPointTests
         Return grader
     End Function
 
-    Private Shared Function Failed(ByVal grader As CSFPPT2013) As String
-        Return String.Join(",", grader.outputStr.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).
-            Where(Function(l) Not l.Contains("得5分")).Select(Function(l) l.Substring(1, l.IndexOf("題") - 1)))
-    End Function
-
     <Fact>
     Public Sub An_exam_grades_to_its_score_and_feedback()
         Dim grader = Grade(New Exam("show.ppt_", Answer, "show.pptx", Candidate,
@@ -78,7 +73,7 @@ Public Class PowerPointTests
             "1|6|5|10|1|shape|badge|x",
             "1|7|5|11|1|x|x|ZOrderPosition|Logo,Title",
             "1|8|5|11|1|x|x|ZOrderPosition|Title,Logo"))
-        Assert.Equal("2,4,6,8", Failed(grader))
+        Assert.Equal("2,4,6,8", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>
@@ -102,7 +97,7 @@ Public Class PowerPointTests
         File.WriteAllText(Path.Combine(exam.CandidateFolder, "media", "media.png"), "")
         File.WriteAllText(Path.Combine(exam.CandidateFolder, "handout.docx"), "<Document><Paragraphs><Paragraph><Range Text=""Slide 1""/></Paragraph></Paragraphs></Document>")
         File.WriteAllText(Path.Combine(exam.CandidateFolder, "data.xlsx"), "<Workbook><Sheets><Sheet Name=""S1""><Cell Address=""A1"" Value=""5""><Font Bold=""True""/></Cell></Sheet></Sheets></Workbook>")
-        Assert.Equal("2,4,6,8,10", Failed(Grade(exam)))
+        Assert.Equal("2,4,6,8,10", TestFiles.Failed(Grade(exam).outputStr))
     End Sub
 
     Private Const Rich As String =
@@ -148,6 +143,6 @@ Public Class PowerPointTests
             "1|19|5|1|-3|shapename|hm|Name",
             "1|20|5|1|-4|shapename|nm|Name",
             "1|21|5|1|0|mastershape|tm|Name"))
-        Assert.Equal("14", Failed(grader))
+        Assert.Equal("14", TestFiles.Failed(grader.outputStr))
     End Sub
 End Class

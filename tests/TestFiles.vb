@@ -18,6 +18,12 @@ Public Module TestFiles
         Return Path.Combine(dir, name)
     End Function
 
+    ''' <summary>The item numbers of a grader's outputStr that earned no points (of 5).</summary>
+    Public Function Failed(ByVal outputStr As String) As String
+        Return String.Join(",", outputStr.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).
+            Where(Function(l) l.StartsWith("第") And Not l.Contains("得5分")).Select(Function(l) l.Substring(1, l.IndexOf("題") - 1)))
+    End Function
+
     ''' <summary>The table that set_data writes and a DataGridView shows.</summary>
     Public Function MessageTable() As DataTable
         Dim dt As New DataTable()

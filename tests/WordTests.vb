@@ -45,12 +45,6 @@ Public Class WordTests
         Return Grade(New Exam("report.doc_", Answer, "report.docx", Candidate, rules), "report.docx")
     End Function
 
-    ''' <summary>The item numbers that earned no points, from outputStr.</summary>
-    Private Shared Function Failed(ByVal grader As CSFWORD2013) As String
-        Return String.Join(",", grader.outputStr.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).
-            Where(Function(l) Not l.Contains("得5分")).Select(Function(l) l.Substring(1, l.IndexOf("題") - 1)))
-    End Function
-
     <Fact>
     Public Sub An_exam_grades_to_its_score_and_feedback_and_Close_removes_its_copies()
         Dim exam As New Exam("report.doc_", Answer, "report.docx", Candidate,
@@ -93,7 +87,7 @@ Public Class WordTests
             "1|2|5|1|x|character|1|Text|2-3",
             "1|3|5|1|x|cell,Range|1|Text|1-2",
             "1|4|5|1|x|cell,Range|1|Text|2-3")
-        Assert.Equal("2,4", Failed(Grade(exam, candidateName)))
+        Assert.Equal("2,4", TestFiles.Failed(Grade(exam, candidateName).outputStr))
     End Sub
 
     <Fact>
@@ -111,7 +105,7 @@ Public Class WordTests
                            "1|12|5|15|x|document|x|x|x|Annual|Title",
                            "1|13|5|13|x|document|x|x|x|pw",
                            "1|14|5|13|x|document|x|x|x|no")
-        Assert.Equal("2,4,9,11,12,14", Failed(grader))
+        Assert.Equal("2,4,9,11,12,14", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>
@@ -130,6 +124,6 @@ Public Class WordTests
             "1|11|5|14|x|character|1|Text|3")
         File.WriteAllText(Path.Combine(exam.AnswerFolder, "logo.jpg"), "<Shape AlternativeText=""logo"" Width=""100""/>")
         File.WriteAllText(Path.Combine(exam.AnswerFolder, "chart.jpg"), "<Chart/>")
-        Assert.Equal("2,4,7,9,11", Failed(Grade(exam, "report.docx")))
+        Assert.Equal("2,4,7,9,11", TestFiles.Failed(Grade(exam, "report.docx").outputStr))
     End Sub
 End Class

@@ -87,6 +87,14 @@ Namespace Microsoft.Office.Core
             Return Xml.Elements().FirstOrDefault(Function(e) String.Equals(e.Name.LocalName, name, StringComparison.OrdinalIgnoreCase))
         End Function
 
+        ''' <summary>Throws unless the element has no Password or the password is it.</summary>
+        Protected Sub CheckPassword(ByVal password As Object)
+            Dim a = Attr("Password")
+            If a IsNot Nothing AndAlso a.Value <> CStr(password) Then
+                Throw New UnauthorizedAccessException("The password is incorrect.")
+            End If
+        End Sub
+
         ''' <summary>The default member: the Value attribute, or Nothing.</summary>
         Protected Function DefaultValue() As Object
             Dim a = Attr("Value")

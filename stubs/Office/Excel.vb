@@ -69,10 +69,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>Throws when the password is not the sheet's Password.</summary>
         Public Sub Unprotect(Optional ByVal Password As Object = Nothing)
-            Dim a = Attr("Password")
-            If a IsNot Nothing AndAlso a.Value <> CStr(Password) Then
-                Throw New UnauthorizedAccessException("The password you supplied is not correct.")
-            End If
+            CheckPassword(Password)
         End Sub
     End Class
 

@@ -29,10 +29,7 @@ Namespace Microsoft.Office.Interop.Word
 
         ''' <summary>Throws when the password is not the document's Password.</summary>
         Public Sub Unprotect(Optional ByVal Password As Object = Nothing)
-            Dim a = Attr("Password")
-            If a IsNot Nothing AndAlso a.Value <> CStr(Password) Then
-                Throw New UnauthorizedAccessException("The password is incorrect.")
-            End If
+            CheckPassword(Password)
         End Sub
     End Class
 
