@@ -157,15 +157,12 @@ Namespace Microsoft.Office.Core
         End Function
 
         Public Overrides Function TryGetMember(ByVal binder As GetMemberBinder, ByRef result As Object) As Boolean
-            Return TryInvokeMember(Nothing, New Object() {}, result, binder.Name)
+            result = Member(binder.Name)
+            Return True
         End Function
 
         Public Overrides Function TryInvokeMember(ByVal binder As InvokeMemberBinder, ByVal args() As Object, ByRef result As Object) As Boolean
-            Return TryInvokeMember(binder, args, result, binder.Name)
-        End Function
-
-        Private Overloads Function TryInvokeMember(ByVal binder As InvokeMemberBinder, ByVal args() As Object, ByRef result As Object, ByVal name As String) As Boolean
-            result = Member(name, args)
+            result = Member(binder.Name, args)
             Return True
         End Function
 
