@@ -57,39 +57,46 @@ Partial Public Class CSFEXCEL2013
         If sType = 2 Then
             fileName = _currentFile.Replace("xlsx", _tag_file.Substring(_tag_file.Length - 4))
         End If
-        Dim parts() As String = objectStr.Split(",")
-        Dim sheet As Object = _ex.Workbooks(fileName).Sheets(sheetName)
-        Dim obj As Object
-        Dim steps As Integer = 1
-        If parts(0).StartsWith("cell") Then
-            obj = sheet.Range(cellAddress)
-            If index > 0 Then
-                obj = obj.Cells(index)
-            End If
-            If compare = "7" Then
-                If sType = 2 Then
-                    oRange = obj
-                    obj = obj.FormatConditions(1)
+        Try
+            Dim parts() As String = objectStr.Split(",")
+            Dim sheet As Object = _ex.Workbooks(fileName).Sheets(sheetName)
+            Dim obj As Object
+            Dim steps As Integer = 1
+            If parts(0).StartsWith("cell") Then
+                obj = sheet.Range(cellAddress)
+                If index > 0 Then
+                    obj = obj.Cells(index)
                 End If
-                Return obj
+                If compare = "7" Then
+                    If sType = 2 Then
+                        oRange = obj
+                        obj = obj.FormatConditions(1)
+                    End If
+                    Return obj
+                End If
+                index = 0
+            ElseIf parts(0) = "sheet" Then
+                obj = sheet
+            ElseIf parts(0) = "shape" Then
+                obj = getShapeObj(fileName, parts(1))
+                steps = 2
+            ElseIf parts(0) = "group" Then
+                obj = getGroupShapeObj(fileName, Convert.ToInt32(parts(1)), parts(2))
+                steps = 3
+            Else
+                obj = CallByName(sheet, parts(0), CallType.Get)
             End If
-            index = 0
-        ElseIf parts(0) = "sheet" Then
-            obj = sheet
-        ElseIf parts(0) = "shape" Then
-            obj = getShapeObj(fileName, parts(1))
-            steps = 2
-        ElseIf parts(0) = "group" Then
-            obj = getGroupShapeObj(fileName, Convert.ToInt32(parts(1)), parts(2))
-            steps = 3
-        Else
-            obj = CallByName(sheet, parts(0), CallType.Get)
-        End If
-        obj = utility.get_path_obj(obj, parts, steps)
-        If index > 0 Then
-            obj = obj(index)
-        End If
-        Return obj
+            obj = utility.get_path_obj(obj, parts, steps)
+            If index > 0 Then
+                obj = obj(index)
+            End If
+            Return obj
+        Catch ex As Exception
+            ' What the candidate's workbook lacks, such as a renamed sheet, is logged and read as
+            ' Nothing, so the Compare method fails the item.
+            _Log.WriteLine(num & " error =>" & ex.Message)
+            Return Nothing
+        End Try
     End Function
 
     Public Sub jn()

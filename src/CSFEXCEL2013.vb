@@ -214,6 +214,8 @@ Partial Public Class CSFEXCEL2013
                 ' A missing student file stops grading before any rule is read. outputStr is
                 ' replaced by that message alone, and the totals stay as they were.
                 _outputStr = utility.get_txt(2, sFile(i))
+                ' Close deletes sFilecopy, so it keeps only the copies made before this file.
+                ReDim Preserve sFilecopy(i - 1)
                 sr.Close()
                 _Log.Close()
                 Exit Sub

@@ -387,50 +387,57 @@ Partial Public Class CSFPPT2013
     ''' Nothing.
     ''' </summary>
     Public Function getObject(ByVal fileIndex As Integer) As Object
-        Dim parts() As String = objType.Split(",")
-        Dim obj As Object = Nothing
-        Dim sIndex As Integer = Convert.ToInt32(objIndex)
-        Select Case parts(0)
-            Case "presentation"
-                obj = _pt.Presentations(fileIndex)
-            Case "slide"
-                select_object(fileIndex, Nothing)
-                obj = _pt.Presentations(fileIndex).Slides(sIndex)
-            Case "shape", "alternative_shape"
-                obj = getShapeObj(fileIndex, objData)
-            Case "shapename"
-                obj = getShapeObjbyName(fileIndex, objData)
-            Case "autoshape"
-                obj = getAShapeObj(fileIndex, objData)
-            Case "text"
-                obj = getTextObj(fileIndex, sIndex, objData)
-            Case "text1"
-                obj = getTextObj1(fileIndex, sIndex, objData)
-            Case "note"
-                obj = getNoteTextObj(fileIndex, sIndex, objData)
-            Case "groupshape"
-                obj = getShape_from_group(fileIndex, sIndex, objData)
-            Case "grouptext"
-                If objData.IndexOf("^") > -1 Then
-                    obj = getTextObj_from_group(fileIndex, sIndex, objData.Split("^")(1), objData.Split("^")(0))
-                Else
-                    obj = getTextObj_from_group(fileIndex, sIndex, objData)
-                End If
-            Case "mastershape"
-                obj = getMasterShapeObj(fileIndex, objData, sIndex)
-            Case "mastertext"
-                obj = getMasterTextObj(fileIndex, sIndex, objData)
-            Case "hyperlink"
-                obj = getHyperlinkObj(fileIndex, objData)
-            Case "chart"
-                obj = getChart(fileIndex, objData)
-            Case "table"
-                obj = getTable(fileIndex, objData)
-            Case "effect", "timing"
-                Dim effectOf() As String = objData.Split("^")
-                obj = getMainSequence(fileIndex, sIndex, getShapeObj(fileIndex, effectOf(0)), If(parts(0) = "effect", 0, 1), Convert.ToInt32(effectOf(1)))
-        End Select
-        Return get_path_obj(obj, parts, 1)
+        Try
+            Dim parts() As String = objType.Split(",")
+            Dim obj As Object = Nothing
+            Dim sIndex As Integer = Convert.ToInt32(objIndex)
+            Select Case parts(0)
+                Case "presentation"
+                    obj = _pt.Presentations(fileIndex)
+                Case "slide"
+                    select_object(fileIndex, Nothing)
+                    obj = _pt.Presentations(fileIndex).Slides(sIndex)
+                Case "shape", "alternative_shape"
+                    obj = getShapeObj(fileIndex, objData)
+                Case "shapename"
+                    obj = getShapeObjbyName(fileIndex, objData)
+                Case "autoshape"
+                    obj = getAShapeObj(fileIndex, objData)
+                Case "text"
+                    obj = getTextObj(fileIndex, sIndex, objData)
+                Case "text1"
+                    obj = getTextObj1(fileIndex, sIndex, objData)
+                Case "note"
+                    obj = getNoteTextObj(fileIndex, sIndex, objData)
+                Case "groupshape"
+                    obj = getShape_from_group(fileIndex, sIndex, objData)
+                Case "grouptext"
+                    If objData.IndexOf("^") > -1 Then
+                        obj = getTextObj_from_group(fileIndex, sIndex, objData.Split("^")(1), objData.Split("^")(0))
+                    Else
+                        obj = getTextObj_from_group(fileIndex, sIndex, objData)
+                    End If
+                Case "mastershape"
+                    obj = getMasterShapeObj(fileIndex, objData, sIndex)
+                Case "mastertext"
+                    obj = getMasterTextObj(fileIndex, sIndex, objData)
+                Case "hyperlink"
+                    obj = getHyperlinkObj(fileIndex, objData)
+                Case "chart"
+                    obj = getChart(fileIndex, objData)
+                Case "table"
+                    obj = getTable(fileIndex, objData)
+                Case "effect", "timing"
+                    Dim effectOf() As String = objData.Split("^")
+                    obj = getMainSequence(fileIndex, sIndex, getShapeObj(fileIndex, effectOf(0)), If(parts(0) = "effect", 0, 1), Convert.ToInt32(effectOf(1)))
+            End Select
+            Return get_path_obj(obj, parts, 1)
+        Catch ex As Exception
+            ' What the candidate's presentation lacks, such as a slide, is logged and read as
+            ' Nothing, so the Compare method fails the item.
+            _Log.WriteLine(num + " error =>" + ex.Message)
+            Return Nothing
+        End Try
     End Function
     ''' <summary>
     ''' With exactly two presentations the index passes through unchanged. Otherwise 1→1, 2→3, 3→2

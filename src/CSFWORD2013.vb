@@ -353,35 +353,42 @@ Partial Public Class CSFWORD2013
     ''' and a number as an item, as in "paragraph,Range,Font" or "table,Rows,1".
     ''' </summary>
     Public Function getObject(ByVal sType As Integer) As Object
-        Dim fileIndex As Integer = Array.IndexOf(_sDocxFile.Split(","), _currentFile) + 1
-        If sType = 2 Then
-            fileIndex += _fileCount
-        End If
-        Dim doc As Object = _wd.Documents(fileIndex)
-        Dim fileName As String = doc.Name
-        Dim parts() As String = objType.Split(",")
-        Dim obj As Object
-        Select Case parts(0)
-            Case "document"
-                obj = doc
-            Case "paragraph"
-                obj = doc.Paragraphs(Convert.ToInt32(objData))
-            Case "character"
-                obj = getCharacter(fileName, doc.Paragraphs(Convert.ToInt32(objData)))
-            Case "table"
-                obj = doc.Tables(Convert.ToInt32(objData))
-            Case "cell"
-                Dim inTable As Integer = -1
-                If _StrScore.Length > 10 AndAlso IsNumeric(_StrScore(10)) Then
-                    inTable = Convert.ToInt32(_StrScore(10))
-                End If
-                obj = getCell(fileName, doc.Tables(Convert.ToInt32(objData)), 0, inTable, _StrScore(8).Trim)
-            Case "shape"
-                obj = getHShape(doc, objData)
-            Case Else
-                obj = CallByName(doc, parts(0), CallType.Get)
-        End Select
-        Return utility.get_path_obj(obj, parts, 1)
+        Try
+            Dim fileIndex As Integer = Array.IndexOf(_sDocxFile.Split(","), _currentFile) + 1
+            If sType = 2 Then
+                fileIndex += _fileCount
+            End If
+            Dim doc As Object = _wd.Documents(fileIndex)
+            Dim fileName As String = doc.Name
+            Dim parts() As String = objType.Split(",")
+            Dim obj As Object
+            Select Case parts(0)
+                Case "document"
+                    obj = doc
+                Case "paragraph"
+                    obj = doc.Paragraphs(Convert.ToInt32(objData))
+                Case "character"
+                    obj = getCharacter(fileName, doc.Paragraphs(Convert.ToInt32(objData)))
+                Case "table"
+                    obj = doc.Tables(Convert.ToInt32(objData))
+                Case "cell"
+                    Dim inTable As Integer = -1
+                    If _StrScore.Length > 10 AndAlso IsNumeric(_StrScore(10)) Then
+                        inTable = Convert.ToInt32(_StrScore(10))
+                    End If
+                    obj = getCell(fileName, doc.Tables(Convert.ToInt32(objData)), 0, inTable, _StrScore(8).Trim)
+                Case "shape"
+                    obj = getHShape(doc, objData)
+                Case Else
+                    obj = CallByName(doc, parts(0), CallType.Get)
+            End Select
+            Return utility.get_path_obj(obj, parts, 1)
+        Catch ex As Exception
+            ' What the candidate's document lacks, such as a table, is logged and read as Nothing,
+            ' so the Compare method fails the item.
+            _Log.WriteLine(num & " error =>" & ex.Message)
+            Return Nothing
+        End Try
     End Function
 
     Public Function Compare2(ByVal o1 As Object, ByVal o2 As Object, ByVal diss As Double) As Boolean

@@ -34,6 +34,7 @@ Partial Class MainForm
         Me.dgvMessages.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgvMessages.Name = "dgvMessages"
         Me.dgvMessages.ReadOnly = True
+        Me.dgvMessages.AllowUserToAddRows = False
         '
         'txtResult
         '

@@ -46,7 +46,7 @@ Public Class MainForm
             CallByName(grader, "s" & ext & "Path", CallType.Let, Arguments(3))
             CallByName(grader, "s" & ext & "File", CallType.Let, Arguments(4))
             grader.ansFile = Arguments(5)
-            grader.AppPath = Application.StartupPath
+            grader.AppPath = Arguments(1)
             grader.AnsPath = Arguments(1) & "\"
             grader.examin_number = If(Arguments.Length > 6, Arguments(6), "")
             grader.progress = progress

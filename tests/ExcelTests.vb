@@ -32,12 +32,12 @@ Public Class ExcelTests
         Thread.CurrentThread.CurrentCulture = New CultureInfo("zh-TW")
     End Sub
 
-    Private Shared Function Grade(ByVal exam As Exam) As CSFEXCEL2013
+    Private Shared Function Grade(ByVal exam As Exam, Optional ByVal candidateFiles As String = "book.xlsx") As CSFEXCEL2013
         Dim grader As New CSFEXCEL2013 With {.AppPath = exam.Folder, .AnsPath = exam.AnswerFolder, .msg_dt = TestFiles.MessageTable(), .examin_number = "1"}
         grader.aXlsxPath = exam.AnswerFolder
         grader.aXlsxFile = "book.xls_"
         grader.sXlsxPath = exam.CandidateFolder
-        grader.sXlsxFile = "book.xlsx"
+        grader.sXlsxFile = candidateFiles
         grader.ansFile = exam.Key
         grader.execScore()
         Return grader
@@ -73,10 +73,23 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
-    Public Sub A_missing_candidate_file_ends_grading_with_its_message()
-        Dim grader = Grade(New Exam("book.xls_", Answer, "book.xlsx", Nothing, "1|1|5|1|1|S1|A1|cell|Text"))
+    Public Sub A_missing_candidate_file_ends_grading_with_its_message_and_Close_keeps_the_other_workbook()
+        Dim exam As New Exam("book.xls_", Answer, "book.xlsx", Candidate, "1|1|5|1|1|S1|A1|cell|Text")
+        Dim grader = Grade(exam, "a.xlsx,book.xlsx")
+        grader.Close()
         Assert.Equal(0, grader.eScore)
-        Assert.Equal("找不到book.xlsx檔案，無法評分", grader.outputStr)
+        Assert.Equal("找不到a.xlsx檔案，無法評分", grader.outputStr)
+        Assert.True(File.Exists(Path.Combine(exam.CandidateFolder, "book.xlsx")))
+    End Sub
+
+    <Fact>
+    Public Sub A_rule_on_a_sheet_the_candidate_renamed_fails_and_grading_goes_on()
+        Dim grader = Grade(New Exam("book.xls_", Answer, "book.xlsx", Candidate.Replace("<Sheet Name=""S2""", "<Sheet Name=""S3"""),
+            "1|1|5|1|1|S2|x|sheet|Name",
+            "1|2|5|1|1|S1|A1|cell,Font|Bold"))
+        grader.Close()
+        Assert.Equal(5, grader.Score)
+        Assert.Equal("1", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>

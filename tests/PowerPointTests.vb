@@ -63,6 +63,16 @@ Public Class PowerPointTests
     End Sub
 
     <Fact>
+    Public Sub A_rule_on_a_slide_the_candidate_lacks_fails_and_grading_goes_on()
+        Dim twoSlides = Answer.Replace("</Slides>", "<Slide><Shapes><Shape Name=""Chart"" AlternativeText=""chart""/></Shapes></Slide></Slides>")
+        Dim grader = Grade(New Exam("show.ppt_", twoSlides, "show.pptx", Answer,
+            "1|1|5|1|2|shape|chart|Name",
+            "1|2|5|1|1|shape,TextFrame,TextRange|title|Text"))
+        Assert.Equal(5, grader.Score)
+        Assert.Equal("1", TestFiles.Failed(grader.outputStr))
+    End Sub
+
+    <Fact>
     Public Sub Shape_rules_pass_and_fail()
         Dim grader = Grade(New Exam("show.ppt_", Answer, "show.pptx", Candidate,
             "1|1|5|2|1|shape|logo|Top|2",

@@ -77,6 +77,17 @@ Public Class WordTests
         Assert.Equal("找不到report.docx檔案，無法評分", grader.outputStr)
     End Sub
 
+    <Fact>
+    Public Sub A_rule_on_a_table_the_candidate_lacks_fails_and_grading_goes_on()
+        Dim withoutTable = Text.RegularExpressions.Regex.Replace(Answer, "<Tables>.*</Tables>", "")
+        Dim grader = Grade(New Exam("report.doc_", Answer, "report.docx", withoutTable,
+            "1|1|5|1|x|cell,Range|1|Text|1",
+            "1|2|5|1|x|paragraph,Range,Font|1|Bold"), "report.docx")
+        grader.Close()
+        Assert.Equal(5, grader.Score)
+        Assert.Equal("1", TestFiles.Failed(grader.outputStr))
+    End Sub
+
     <Theory>
     <InlineData("report.docx")>
     <InlineData("wpa01.docx")>
