@@ -5,7 +5,8 @@ Public Class ExcelTests
     Private Const Answer As String =
         "<Workbook><Sheets><Sheet Name=""S1"">" &
         "<Cell Address=""A1"" Value=""Total"" Text=""Total""><Font Bold=""True""/></Cell>" &
-        "<Cell Address=""B1"" Value=""10.5"" Text=""10.5""/><Cell Address=""A2"" Value=""x"" Text=""x""/>" &
+        "<Cell Address=""B1"" Value=""10.5"" Text=""10.5""><Font Bold=""True""/></Cell>" &
+        "<Cell Address=""A2"" Value=""x"" Text=""x"" NumberFormat=""0.0""><Font Bold=""True""/></Cell>" &
         "<Cell Address=""C1"" Value=""a"" Text=""a"" NumberFormat=""0.00""/><Cell Address=""C2"" Value=""a"" Text=""a"" NumberFormat=""0.00""/>" &
         "<Cell Address=""D1""><FormatConditions><FormatCondition Type=""2"" Formula1=""=A1&gt;5""/></FormatConditions></Cell>" &
         "<Cell Address=""D2""><FormatConditions><FormatCondition Type=""1"" Formula1=""=4""/></FormatConditions></Cell>" &
@@ -18,14 +19,14 @@ Public Class ExcelTests
         "</Sheet><Sheet Name=""S2"" HasPassword=""False""/></Sheets></Workbook>"
 
     ''' <summary>
-    ''' The candidate's workbook: A1 differs in case, B1 by 0.3, A2 and C2 in text, D2's condition
-    ''' in its formula, the arrow by a row, the chart in its second category and its XValues; its
-    ''' sheet has a password.
+    ''' The candidate's workbook: A1 differs in case, B1 by 0.3, A2 and C2 in text, A2 in its number
+    ''' format and boldness, D2's condition in its formula, the arrow by a row, the chart in its
+    ''' second category and its XValues; its sheet has a password.
     ''' </summary>
     Private Shared ReadOnly Candidate As String = Answer.Replace("""Total""", """total""").Replace("10.5", "10.8").
         Replace("""x""", """y""").Replace("<Cell Address=""C2"" Value=""a"" Text=""a""", "<Cell Address=""C2"" Value=""b"" Text=""b""").
         Replace("=4", "=3").Replace("TopLeftCell=""A1"" BottomRightCell=""A1""", "TopLeftCell=""A2"" BottomRightCell=""A2""").
-        Replace("""Feb""", """Mar""").Replace("<i Value=""3""/>", "").Replace("<Sheet Name=""S1"">", "<Sheet Name=""S1"" HasPassword=""True"" Password=""pw"">")
+        Replace("NumberFormat=""0.0""><Font Bold=""True""/>", "NumberFormat=""0.00""><Font Bold=""False""/>").Replace("""Feb""", """Mar""").Replace("<i Value=""3""/>", "").Replace("<Sheet Name=""S1"">", "<Sheet Name=""S1"" HasPassword=""True"" Password=""pw"">")
 
     Public Sub New()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -101,8 +102,11 @@ Public Class ExcelTests
             "1|4|5|2|1|S1|A1|cell|Text|tot^x",
             "1|5|5|2|1|S1|A1|cell|Text|x^q|Not",
             "1|6|5|2|1|S1|A1|cell|Text|q^to|Not",
-            "1|7|5|2|1|S1|A1|cell|Text|tot|compare_origion"))
-        Assert.Equal("1,4,6,7", TestFiles.Failed(grader.outputStr))
+            "1|7|5|2|1|S1|A1|cell|Text|tot|compare_origion",
+            "1|8|5|1|1|S1|A2|cell|NumberFormat",
+            "1|9|5|1|1|S1|A1:B1|cell,Font|Bold|All",
+            "1|10|5|1|1|S1|A1:A2|cell,Font|Bold|All"))
+        Assert.Equal("1,4,6,7,8,10", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>

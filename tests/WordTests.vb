@@ -117,6 +117,8 @@ Public Class WordTests
                            "1|13|5|13|x|document|x|x|x|pw",
                            "1|14|5|13|x|document|x|x|x|no")
         Assert.Equal("2,4,9,11,12,14", TestFiles.Failed(grader.outputStr))
+        Dim unprotected As New Exam("report.doc_", Answer, "report.docx", Answer, "1|1|5|13|x|document|x|x|x|pw")
+        Assert.Equal("1", TestFiles.Failed(Grade(unprotected, "report.docx").outputStr))
     End Sub
 
     <Fact>

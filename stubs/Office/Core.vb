@@ -18,7 +18,7 @@ Namespace Microsoft.Office.Core
         Inherits DynamicObject
         Implements IEnumerable, IConvertible
 
-        Protected ReadOnly Xml As XElement
+        Protected Friend ReadOnly Xml As XElement
 
         Public Sub New(ByVal element As XElement)
             Xml = element
@@ -69,11 +69,14 @@ Namespace Microsoft.Office.Core
             End Select
         End Function
 
-        ''' <summary>Whole numbers as Integer, other numbers as Double, True and False as Boolean.</summary>
+        ''' <summary>
+        ''' A number written in its own invariant form ("98", "-3", "120.5") as Integer or Double, True
+        ''' and False as Boolean; other text, such as "0.00" or "007", stays a String.
+        ''' </summary>
         Public Shared Function Typed(ByVal text As String) As Object
             Dim i As Integer, d As Double
-            If Integer.TryParse(text, NumberStyles.Integer, CultureInfo.InvariantCulture, i) Then Return i
-            If Double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return d
+            If Integer.TryParse(text, NumberStyles.Integer, CultureInfo.InvariantCulture, i) AndAlso i.ToString(CultureInfo.InvariantCulture) = text Then Return i
+            If Double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, d) AndAlso d.ToString(CultureInfo.InvariantCulture) = text Then Return d
             If String.Equals(text, "True", StringComparison.OrdinalIgnoreCase) Then Return True
             If String.Equals(text, "False", StringComparison.OrdinalIgnoreCase) Then Return False
             Return text

@@ -131,8 +131,14 @@ Namespace Microsoft.Office.Interop.Excel
             For i As Integer = 1 To cellList.Count
                 Dim value As Object = Nothing
                 If Not Cells(i).TryMember(name, args, value) Then Return False
-                values.Add(Unwrap(value))
+                values.Add(value)
             Next
+            ' A member that is an object in each cell, such as Font, is the block of those objects.
+            If values.All(Function(v) TypeOf v Is OfficeObject) Then
+                result = New Range(values.Select(Function(v) CType(v, OfficeObject).Xml).ToList())
+                Return True
+            End If
+            values = values.Select(AddressOf Unwrap).ToList()
             result = If(values.All(Function(v) Object.Equals(v, values(0))), values(0), Nothing)
             Return True
         End Function

@@ -27,8 +27,9 @@ Namespace Microsoft.Office.Interop.Word
             End Get
         End Property
 
-        ''' <summary>Throws when the password is not the document's Password.</summary>
+        ''' <summary>Throws when the document has no Password or the password is not it.</summary>
         Public Sub Unprotect(Optional ByVal Password As Object = Nothing)
+            If Attr("Password") Is Nothing Then Throw New InvalidOperationException("The document is not protected.")
             CheckPassword(Password)
         End Sub
     End Class
