@@ -26,7 +26,8 @@ Public Class ExcelTests
     Private Shared ReadOnly Candidate As String = Answer.Replace("""Total""", """total""").Replace("10.5", "10.8").
         Replace("""x""", """y""").Replace("<Cell Address=""C2"" Value=""a"" Text=""a""", "<Cell Address=""C2"" Value=""b"" Text=""b""").
         Replace("=4", "=3").Replace("TopLeftCell=""A1"" BottomRightCell=""A1""", "TopLeftCell=""A2"" BottomRightCell=""A2""").
-        Replace("NumberFormat=""0.0""><Font Bold=""True""/>", "NumberFormat=""0.00""><Font Bold=""False""/>").Replace("""Feb""", """Mar""").Replace("<i Value=""3""/>", "").Replace("<Sheet Name=""S1"">", "<Sheet Name=""S1"" HasPassword=""True"" Password=""pw"">")
+        Replace("NumberFormat=""0.0""><Font Bold=""True""/>", "NumberFormat=""0.00""><Font Bold=""False""/>").
+        Replace("""Feb""", """Mar""").Replace("<i Value=""3""/>", "").Replace("<Sheet Name=""S1"">", "<Sheet Name=""S1"" HasPassword=""True"" Password=""pw"">")
 
     Public Sub New()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
