@@ -193,11 +193,11 @@ Partial Public Class CSFPPT2013
                 _pt.Presentations.Open(_sPptxPath & "\" & sFile(i), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
                 set_data("開啟學生做答檔", "開啟成功", retData, False, msg_dt)
             Else
-                ' A missing student file stops grading. The active presentation is closed and its
+                ' A missing student file stops grading. The last decoded answer is closed and its
                 ' file deleted, and outputStr holds the not-found message instead of feedback.
-                fileID1 = _pt.ActivePresentation.FullName
+                fileID1 = _pt.Presentations(_fileCount).FullName
                 set_data("開啟學生做答檔", "開啟失敗", retData, False, msg_dt)
-                _pt.ActivePresentation.Close()
+                _pt.Presentations(_fileCount).Close()
                 If System.IO.File.Exists(fileID1) Then
                     System.IO.File.Delete(fileID1)
                 End If

@@ -22,12 +22,12 @@ Public Class PowerPointTests
         Thread.CurrentThread.CurrentCulture = New CultureInfo("zh-TW")
     End Sub
 
-    Private Shared Function Grade(ByVal exam As Exam) As CSFPPT2013
+    Private Shared Function Grade(ByVal exam As Exam, Optional ByVal candidateFiles As String = "show.pptx") As CSFPPT2013
         Dim grader As New CSFPPT2013 With {.AppPath = exam.Folder, .AnsPath = exam.AnswerFolder & "\", .msg_dt = TestFiles.MessageTable(), .examin_number = "1"}
         grader.aPptxPath = exam.AnswerFolder
         grader.aPptxFile = "show.ppt_"
         grader.sPptxPath = exam.CandidateFolder
-        grader.sPptxFile = "show.pptx"
+        grader.sPptxFile = candidateFiles
         grader.ansFile = exam.Key
         grader.execScore()
         grader.Close()
@@ -55,11 +55,15 @@ Public Class PowerPointTests
     End Sub
 
     <Fact>
-    Public Sub A_missing_candidate_file_ends_grading()
+    Public Sub A_missing_candidate_file_ends_grading_and_removes_only_the_decoded_answer()
         Dim exam As New Exam("show.ppt_", Answer, "show.pptx", Nothing, "1|1|5|1|1|shape|logo|Name")
         Dim grader = Grade(exam)
         Assert.Equal("show.pptx is not found", grader.outputStr)
         Assert.False(File.Exists(Path.Combine(exam.AnswerFolder, "show.xxxx")))
+        Dim second As New Exam("show.ppt_", Answer, "show.pptx", Candidate, "1|1|5|1|1|shape|logo|Name")
+        Assert.Equal("b.pptx is not found", Grade(second, "show.pptx,b.pptx").outputStr)
+        Assert.False(File.Exists(Path.Combine(second.AnswerFolder, "show.xxxx")))
+        Assert.True(File.Exists(Path.Combine(second.CandidateFolder, "show.pptx")))
     End Sub
 
     <Fact>

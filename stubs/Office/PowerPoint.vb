@@ -9,13 +9,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public WindowState As PpWindowState
         Public ReadOnly Presentations As New Presentations()
 
-        ''' <summary>The presentation opened last.</summary>
-        Public ReadOnly Property ActivePresentation As Object
-            Get
-                Return Presentations(Presentations.Count)
-            End Get
-        End Property
-
         Public Sub Quit()
             Presentations.Close()
         End Sub
