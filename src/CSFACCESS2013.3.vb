@@ -149,7 +149,7 @@ Partial Public Class CSFACCESS2013
                         ElseIf fv.IndexOf(ps(j).ToString) > -1 And isFound = False Then   '第一個比對得到的字串
                             isFound = True
                         ElseIf fv.IndexOf(ps(j).ToString) > -1 And isFound = True Then    '第二個比對得到的字串
-                            If i = ps.Length - 1 Then
+                            If j = ps.Length - 1 Then
                                 Return src.controls(i)
                             End If
                         End If
@@ -227,9 +227,9 @@ Partial Public Class CSFACCESS2013
         Try
             line = o2.Properties(propertyName).Value.ToString.ToLower
             v1 = _StrScore(9) '答案關鍵字1 
-            ' If the answer field has no comma, the keyword list becomes the property text itself
-            ' plus an empty entry, so every check finds a match.
-            If v1.IndexOf(",") = -1 Then v1 = line & ","
+            ' If the answer field has no comma, one is added, so the list is that keyword plus an
+            ' empty entry.
+            If v1.IndexOf(",") = -1 Then v1 = v1 & ","
             value_arr = v1.ToLower.Split(",")  '多個關鍵字以逗號隔開，轉小寫比對
 
             ii = 0

@@ -321,6 +321,8 @@ Partial Public Class CSFACCESS2013
 
             End If
 
+            ' RecordCount counts only the rows reached so far, so the last row is reached first.
+            rs2.MoveLast()
             If rs2.RecordCount > 1 Then
                 flag = False
                 _Log.WriteLine("error" & num & objName & "找到" & strSQL & "，但不止一筆")

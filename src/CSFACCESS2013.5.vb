@@ -41,9 +41,11 @@ Partial Public Class CSFACCESS2013
             flag = False
             _Log.WriteLine(ex.ToString)
         Finally
-            _rs1.Close()
-            If Marshal.IsComObject(_rs1) Then Marshal.ReleaseComObject(_rs1)
-            _rs1 = Nothing
+            If _rs1 IsNot Nothing Then
+                _rs1.Close()
+                If Marshal.IsComObject(_rs1) Then Marshal.ReleaseComObject(_rs1)
+                _rs1 = Nothing
+            End If
             ' The loop runs at most once, because _rs2 is set to Nothing inside it.
             While (_rs2 IsNot Nothing)
                 _rs2.Close()
@@ -142,7 +144,7 @@ Partial Public Class CSFACCESS2013
                     Dim T3 As Object = getControl(T2, camp)
                     If (T3 Is Nothing) Then
                         flag = False
-                        _Log.WriteLine("error" + num + objName + "，因為找不到" + C1(4) + C1(1))
+                        _Log.WriteLine("error" + num + objName + "，因為找不到" + C1(i))
                         Return False
                     End If
                     _1Left(i) = T3.left
@@ -166,7 +168,7 @@ Partial Public Class CSFACCESS2013
                     Dim T3 As Object = getControl(T2, camp)
                     If (T3 Is Nothing) Then
                         flag = False
-                        _Log.WriteLine("error" + num + objName + "，因為找不到" + C1(4) + C1(1))
+                        _Log.WriteLine("error" + num + objName + "，因為找不到" + C1(i))
                         Return False
                     End If
                     _1Top(i) = T3.top

@@ -98,7 +98,7 @@ Partial Public Class CSFACCESS2013
             For i = 0 To obj.controls.count - 1
                 If obj.controls(i).Section = Convert.ToInt32(src(1)) Then
                     If obj.controls(i).controltype = t Then
-                        Dim v As String = obj.controls(i).value
+                        Dim v As String = obj.controls(i).value & ""
                         ' The "/" in these formats is the current culture's date separator. The
                         ' three forms accept a padded month and day, an unpadded month, and both
                         ' unpadded.
@@ -195,8 +195,8 @@ Partial Public Class CSFACCESS2013
                 End If
             Next
 
-            ' With a single term there is no pair to compare, so it passes whether or not the term
-            ' was found.
+            ' With a single term there is no pair to compare, so it passes only if the term was
+            ' found.
             If ix.Length >= 2 Then
                 For i = 0 To ix.Length - 2
                     If ix(i) > ix(i + 1) Then
@@ -205,8 +205,10 @@ Partial Public Class CSFACCESS2013
                         Return bl
                     End If
                 Next
-            Else
-
+            ElseIf ix(0) = -1 Then
+                bl = False
+                _Log.WriteLine("error" & num & objName & "設定錯誤，因為在" & propertyName & "屬性找不到" & s(0))
+                Return bl
             End If
             bl = True
             _Log.WriteLine(num & objName & "設定正確")

@@ -166,7 +166,7 @@ Partial Public Class CSFACCESS2013
                 obj1 = getFrmControl(tmp, _StrScore(9))
                 obj2 = getFrmControl(tmp, _StrScore(10))
 
-                ' Both controls are tested before any of their members are read.
+                ' Both controls are tested before any of their members are read, and a missing one fails.
                 If Not (obj1 Is Nothing) And Not (obj2 Is Nothing) Then
                     If propertyName = "Top" Then
                         If obj2.Top >= obj1.top + obj1.height Then
@@ -179,6 +179,9 @@ Partial Public Class CSFACCESS2013
                             Return False
                         End If
                     End If
+                Else
+                    _Log.WriteLine("error" & num & objName & "，因為找不到" & If(obj1 Is Nothing, _StrScore(9), _StrScore(10)))
+                    Return False
                 End If
 
             End If
@@ -291,6 +294,7 @@ Partial Public Class CSFACCESS2013
                     End If
                 End If
             Next
+            returnB = True
             _Log.WriteLine(num & "設定正確")
         ElseIf _StrScore(10) = 2 Then
             Dim objtype_ As String
@@ -322,6 +326,7 @@ Partial Public Class CSFACCESS2013
                     End If
                 End If
             Next
+            returnB = True
             _Log.WriteLine(num & "設定正確")
         Else
 

@@ -27,12 +27,12 @@ Partial Public Class CSFACCESS2013
             ChkStr = _StrScore(9)
 
             If ChkStr.IndexOf(",") = -1 Then
-                ChkStr = newStr & ","
+                ChkStr = ChkStr & ","
             End If
-            ' The expected value is a comma-separated list of words. Each must appear as a
-            ' space-separated word of the actual value, ignoring case. For example, "bold,red"
-            ' passes against "red bold italic".
-            AryStr = ChkStr.ToLower.Split(",")
+            ' The expected value is a comma-separated list of words; empty entries are dropped.
+            ' Each must appear as a space-separated word of the actual value, ignoring case. For
+            ' example, "bold,red" passes against "red bold italic".
+            AryStr = ChkStr.ToLower.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
             Dim i As Integer = 0
             Dim AryNew() As String = newStr.Split(" ")
             For i = 0 To AryStr.Length - 1
@@ -68,6 +68,7 @@ Partial Public Class CSFACCESS2013
             _Log.WriteLine("error" & num & objName & "，因為找不到" & objSubName)
             Return False : Exit Function
         End If
+        Dim rs1 As Object = Nothing, rs2 As Object = Nothing
         Try
             Dim AryStr() As String
             ' Values bind to query parameters by position. The literal "null" is sent as an empty
@@ -83,8 +84,11 @@ Partial Public Class CSFACCESS2013
                     o2.parameters(i).Value = AryStr(i)
                 End If
             Next
-            Dim rs1 = o1.openrecordset
-            Dim rs2 = o2.openrecordset
+            rs1 = o1.openrecordset
+            rs2 = o2.openrecordset
+            ' RecordCount counts only the rows reached so far, so the last row is reached first.
+            If Not rs1.EOF Then rs1.MoveLast()
+            If Not rs2.EOF Then rs2.MoveLast()
             Dim val1 As String = CallByName(rs1, propertyName, CallType.Get).ToString.ToLower
             Dim val2 As String = CallByName(rs2, propertyName, CallType.Get).ToString.ToLower
             ' The two results are compared as lowercase text, not as numbers.
@@ -100,6 +104,9 @@ Partial Public Class CSFACCESS2013
             ret = False
             _Log.WriteLine("error" & ex.Message)
             Return ret
+        Finally
+            If rs1 IsNot Nothing Then rs1.Close()
+            If rs2 IsNot Nothing Then rs2.Close()
         End Try
     End Function
 

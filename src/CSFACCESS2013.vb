@@ -76,13 +76,15 @@ Partial Public Class CSFACCESS2013
             Return Me._sAcdbFile
         End Get
         Set(ByVal value As String)
-            ' Giving a new student file resets both scores before the next execScore.
+            ' Giving a new student file resets both scores, the history and the feedback before
+            ' the next execScore.
             Me._Score = 0
             Me._eScore = 0
+            Me._outputStr = ""
             If _ac1 IsNot Nothing Then
             End If
             If _ScoreHistory IsNot Nothing Then
-                System.Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             Me._sAcdbFile = value
         End Set
@@ -207,35 +209,46 @@ Partial Public Class CSFACCESS2013
 
         Me.sFile = Me._sAcdbFile.Split(",")
         Me.sFilecopy = Me._sAcdbFile.Split(",")
-        For j = 0 To sFile.Length - 1
-            If IO.File.Exists(Me._sAcdbPath & "\" & sFile(j)) Then
-                ' The copy gets the .abcd extension and overwrites any earlier copy. Example:
-                ' stu.accdb becomes stu.abcd. It is taken before Access opens the file, and
-                ' closeObject can save changes into the opened file.
-                Dim ext As String = sFilecopy(j).Substring(sFilecopy(j).LastIndexOf("."))
-                sFilecopy(j) = sFilecopy(j).Replace(ext, ".abcd")
-                System.IO.File.Copy(Me._sAcdbPath & "\" & sFile(j), Me._sAcdbPath & "\" & sFilecopy(j), True)
-                sid = set_data("開啟學生做答檔", "開啟中", 0, True, msg_dt)
-                _ac2.OpenCurrentDatabase(Me._sAcdbPath & "\" & sFile(j))
-                _db2 = _ac2.CurrentDb()
-                set_data("開啟學生做答檔", "開啟成功", sid, False, msg_dt)
-            Else
-                ' sid is -1 here if the first file is missing, otherwise it is the id of the last
-                ' file that opened.
-                set_data("開啟學生做答檔", "開啟失敗", sid, False, msg_dt)
-                Me._outputStr = "找不到" & sFile(j) & "檔案，無法評分"
-                ' A missing student file quits both applications and clears them, so the next
-                ' execScore starts fresh ones. _outputStr then holds only the missing-file
-                ' message.
-                _ac1.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveAll)
-                _ac2.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveAll)
+        Try
+            For j = 0 To sFile.Length - 1
+                If IO.File.Exists(Me._sAcdbPath & "\" & sFile(j)) Then
+                    ' The copy gets the .abcd extension and overwrites any earlier copy. Example:
+                    ' stu.accdb becomes stu.abcd. It is taken before Access opens the file, and
+                    ' closeObject can save changes into the opened file.
+                    Dim ext As String = sFilecopy(j).Substring(sFilecopy(j).LastIndexOf("."))
+                    sFilecopy(j) = sFilecopy(j).Replace(ext, ".abcd")
+                    System.IO.File.Copy(Me._sAcdbPath & "\" & sFile(j), Me._sAcdbPath & "\" & sFilecopy(j), True)
+                    sid = set_data("開啟學生做答檔", "開啟中", 0, True, msg_dt)
+                    _ac2.OpenCurrentDatabase(Me._sAcdbPath & "\" & sFile(j))
+                    _db2 = _ac2.CurrentDb()
+                    set_data("開啟學生做答檔", "開啟成功", sid, False, msg_dt)
+                Else
+                    ' sid is -1 here if the first file is missing, otherwise it is the id of the last
+                    ' file that opened.
+                    set_data("開啟學生做答檔", "開啟失敗", sid, False, msg_dt)
+                    Me._outputStr = "找不到" & sFile(j) & "檔案，無法評分"
+                    ' A missing student file quits both applications and clears them, so the next
+                    ' execScore starts fresh ones. _outputStr then holds only the missing-file
+                    ' message.
+                    _ac1.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveAll)
+                    _ac2.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveAll)
 
-                _ac1 = Nothing
-                _ac2 = Nothing
-                _Log.Close()
-                Exit Sub
-            End If
-        Next
+                    _ac1 = Nothing
+                    _ac2 = Nothing
+                    _Log.Close()
+                    Exit Sub
+                End If
+            Next
+        Catch ex As Exception
+            ' A copy or an open that fails closes the log and both applications before the error
+            ' goes on to the caller.
+            _Log.Close()
+            _ac1.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveNone)
+            _ac2.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveNone)
+            _ac1 = Nothing
+            _ac2 = Nothing
+            Throw
+        End Try
 
         Dim sr As New StreamReader(Me._ansFile)
         Dim line As String = sr.ReadLine
@@ -265,7 +278,7 @@ Partial Public Class CSFACCESS2013
                 End If
                 Debug.Print(items)
                 ' A record with fewer than nine fields makes the indexing below throw. The catch
-                ' then closes both objects and moves on to the next record.
+                ' then logs the error, closes both objects and moves on to the next record.
                 Me._StrScore = items.Split("|")
                 Me.errMsg = get_err_txt(Me._StrScore(0))
                 Me.errMsg = Me.errMsg.Replace("<1>", Me._StrScore(5))
@@ -429,6 +442,7 @@ Partial Public Class CSFACCESS2013
                 End If
 
             Catch ex As Exception
+                _Log.WriteLine(Me.num & " error =>" & ex.Message)
                 Me.closeObject(1)
                 Me.closeObject(2)
             End Try

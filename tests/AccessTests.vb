@@ -5,7 +5,8 @@ Public Class AccessTests
     Private Const Answer As String =
         "<Database><TableDefs><TableDef Name=""Customers""><Fields><Field Name=""ID"" Size=""4""/><Field Name=""Name"" Size=""50""/><Field Name=""City"" Size=""30""/></Fields>" &
         "<Indexes><Index Name=""PrimaryKey"" Primary=""True""/></Indexes>" &
-        "<Rows><Row ID=""1"" Name=""Ann Lee"" City=""Taipei""/><Row ID=""2"" Name=""Bob"" City=""Tainan""/></Rows></TableDef></TableDefs>" &
+        "<Properties><Property Name=""Description"" Value=""Customers in Taipei""/></Properties>" &
+        "<Rows><Row ID=""1"" Name=""Ann Lee"" City=""Taipei""/><Row ID=""2"" Name=""Bob"" City=""Tainan""/><Row ID=""3"" Name=""Cy"" City=""Taipei""/></Rows></TableDef></TableDefs>" &
         "<QueryDefs><QueryDef Name=""TaipeiCustomers"" SQL=""select * from Customers where City = 'Taipei'""/>" &
         "<QueryDef Name=""ByCity"" SQL=""select * from Customers where City = @city""><Parameters><Parameter Name=""city""/></Parameters></QueryDef></QueryDefs>" &
         "<Relations><Relation Name=""CustOrders"" Table=""Customers"" ForeignTable=""Orders""/></Relations>" &
@@ -60,6 +61,14 @@ Public Class AccessTests
         Assert.Equal("第1題:設定正確，得5分" & vbCrLf & "第2題:Customers的City設定錯誤" & vbCrLf & vbCrLf, grader.outputStr)
         Assert.False(File.Exists(Path.Combine(exam.AnswerFolder, "shop.xxxx")))
         Assert.False(File.Exists(Path.Combine(exam.CandidateFolder, "shop.abcd")))
+
+        ' The same grader, handed the candidate's file again, grades it afresh.
+        grader.sAcdbFile = "shop.accdb"
+        grader.execScore()
+        grader.Close()
+        Assert.Equal(5, grader.Score)
+        Assert.Equal(10, grader.eScore)
+        Assert.Equal("第1題:設定正確，得5分" & vbCrLf & "第2題:Customers的City設定錯誤" & vbCrLf & vbCrLf, grader.outputStr)
     End Sub
 
     <Fact>
@@ -110,8 +119,16 @@ Public Class AccessTests
                            "1|8|5|13|5|CustReport|X|x|Caption|customer,table",
                            "1|9|5|13|5|CustReport|X|x|Caption|customer,list",
                            "1|10|5|23|3|ByCity|X|Taipei|RecordCount",
-                           "1|11|5|23|3|ByCity|X|null|RecordCount")
-        Assert.Equal("2,3,5,7,9", TestFiles.Failed(grader.outputStr))
+                           "1|11|5|23|3|ByCity|X|null|RecordCount",
+                           "1|12|5|3|1|Customers|City|Taipei|Name",
+                           "1|13|5|4|1|Orders|1|x|Name",
+                           "1|14|5|10|5|CustReport|X|invoice|Caption",
+                           "1|15|5|15|4|CustForm|X|x|Top|label,name,label0|textbox,name,txtnone",
+                           "1|16|5|26|1|Customers|X|x|Description|taipei",
+                           "1|17|5|26|1|Customers|X|x|Description|tainan",
+                           "1|18|5|22|5|CustReport|X|x|Caption|customer",
+                           "1|19|5|22|5|CustReport|X|x|Caption|list")
+        Assert.Equal("2,3,5,7,9,12,13,14,15,17,19", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>

@@ -368,6 +368,8 @@ Namespace Microsoft.Office.Interop.Access.Dao
         Private ReadOnly names As New List(Of String)
         Private ReadOnly rows As New List(Of Object())
         Private position As Integer
+        ''' <summary>The furthest row reached, as DAO's RecordCount counts them.</summary>
+        Private reached As Integer
 
         Friend Shared Function Query(ByVal connection As SqliteConnection, ByVal sql As String, ByVal parameters As IEnumerable(Of XElement)) As Recordset
             Dim rs As New Recordset()
@@ -394,7 +396,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
         Public ReadOnly Property RecordCount As Integer
             Get
-                Return rows.Count
+                Return Math.Min(rows.Count, reached + 1)
             End Get
         End Property
 
@@ -429,6 +431,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
         Public Sub Move(ByVal Rows As Integer)
             position = Math.Min(position + Rows, Me.rows.Count)
+            reached = Math.Max(reached, position)
         End Sub
 
         Public Sub MoveFirst()
@@ -442,6 +445,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
         Public Sub MoveLast()
             If rows.Count = 0 Then Throw New InvalidOperationException("No current record.")
             position = rows.Count - 1
+            reached = position
         End Sub
 
         Public Function OpenRecordset(Optional ByVal Type As Object = Nothing) As Recordset
