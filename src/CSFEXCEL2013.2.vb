@@ -9,15 +9,15 @@ Partial Public Class CSFEXCEL2013
         Dim s2 As String
         Dim res As Integer = 0
 
-        ' The second character of the first address decides whether the column has one letter or
+        ' The second character of each address decides whether its column has one letter or
         ' two. The range must contain ":", or vSrc(1) is out of bounds.
-        If IsNumeric(vSrc(0).Substring(1, 1).ToLower) And IsNumeric(vSrc(0).Substring(1, 1).ToLower) Then
+        If IsNumeric(vSrc(0).Substring(1, 1).ToLower) And IsNumeric(vSrc(1).Substring(1, 1).ToLower) Then
             s1 = vSrc(0).Substring(0, 1)
             s2 = vSrc(1).Substring(0, 1)
-        ElseIf IsNumeric(vSrc(0).Substring(1, 1).ToLower) And Not IsNumeric(vSrc(0).Substring(1, 1).ToLower) Then
+        ElseIf IsNumeric(vSrc(0).Substring(1, 1).ToLower) And Not IsNumeric(vSrc(1).Substring(1, 1).ToLower) Then
             s1 = vSrc(0).Substring(0, 1)
             s2 = vSrc(1).Substring(0, 2)
-        ElseIf Not IsNumeric(vSrc(0).Substring(1, 1).ToLower) And Not IsNumeric(vSrc(0).Substring(1, 1).ToLower) Then
+        ElseIf Not IsNumeric(vSrc(0).Substring(1, 1).ToLower) And Not IsNumeric(vSrc(1).Substring(1, 1).ToLower) Then
             s1 = vSrc(0).Substring(0, 2)
             s2 = vSrc(1).Substring(0, 2)
         End If
@@ -35,13 +35,14 @@ Partial Public Class CSFEXCEL2013
         Else
 
             ' When the columns differ, the count is columns times rows. For example, "A1:C4" gives
-            ' 3 × 4 = 12.
-            Dim res1 As Integer = Asc(s2.ToLower) - Asc(s1.ToLower) + 1
+            ' 3 × 4 = 12, and "Z1:AB2" gives 3 × 2 = 6.
+            Dim column = Function(letters As String) letters.ToLower.Aggregate(0, Function(n, c) n * 26 + Asc(c) - Asc("a") + 1)
+            Dim res1 As Integer = column(s2) - column(s1) + 1
             If res1 < 0 Then
                 res1 = -res1
             End If
 
-            Dim res2 As Integer = Convert.ToInt32(vSrc(1).Substring(1)) - Convert.ToInt32(vSrc(0).Substring(1)) + 1
+            Dim res2 As Integer = Convert.ToInt32(vSrc(1).Substring(s2.Length)) - Convert.ToInt32(vSrc(0).Substring(s1.Length)) + 1
             If res2 < 0 Then
                 res2 = -res2
             End If
@@ -256,8 +257,9 @@ Partial Public Class CSFEXCEL2013
             End If
             ' Each "^"-separated piece is a case-insensitive substring searched for in c1 only. c2
             ' appears only in the log. With check_exist every piece must occur; otherwise every
-            ' piece must be absent. The first failing piece returns False.
-            Dim vStr() As String = _StrScore(start).Split("^")
+            ' piece must be absent. The first failing piece returns False. Empty pieces, such as
+            ' one left by a trailing "^", are dropped.
+            Dim vStr() As String = _StrScore(start).Split({"^"c}, StringSplitOptions.RemoveEmptyEntries)
 
             For i As Integer = 0 To vStr.Length - 1
                 If check_exist Then
@@ -267,8 +269,6 @@ Partial Public Class CSFEXCEL2013
                         Return res
                     End If
                 Else
-                    ' IndexOf with an empty piece returns 0, so an empty piece always counts as
-                    ' found. This can happen with a trailing "^".
                     If c1.IndexOf(vStr(i).ToLower) > -1 Then
                         res = False
                         _Log.WriteLine("error" & num & objectStr & "." & propertyName & "=" & c1 & " ; " & vStr(i) & " is found.")

@@ -25,9 +25,9 @@ Partial Public Class CSFEXCEL2013
                 c = Me._StrScore.Length - 1
             End If
 
-            ' Fragments are separated by "^". Both sides are lower-cased, so matching ignores
-            ' case.
-            Dim sName() As String = Me._StrScore(c).Split("^"c)
+            ' Fragments are separated by "^" and empty ones are dropped. Both sides are
+            ' lower-cased, so matching ignores case.
+            Dim sName() As String = Me._StrScore(c).Split({"^"c}, StringSplitOptions.RemoveEmptyEntries)
             For s As Integer = 0 To sName.Length - 1
                 ' With check_exist True, every fragment must be present. With False, none may be
                 ' present. The first breach is logged and returns False.
@@ -97,7 +97,7 @@ Partial Public Class CSFEXCEL2013
                     ' Every cell in a multi-cell range must be non-empty. The first empty cell
                     ' ends the check with False.
                     For i = 1 To obj.count
-                        If obj.cells(i).value = "" Then
+                        If CStr(obj.cells(i).value) = "" Then
                             flag = False
                             _Log.WriteLine("error" & Me.num & objectStr & "." & propertyName & "=" & utility.get_obj_attribute_txt("item_exel", "has_data", 0) & " ; " & objectStr & "." & propertyName & "=" & obj.cells(i).value)
                             Return flag
@@ -143,7 +143,7 @@ Partial Public Class CSFEXCEL2013
 
                         If isExitImage = False Then
                             flag = False
-                            _Log.WriteLine("error" & Me.num & objectStr & "." & propertyName & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0) & " ; " & objectStr & "." & _Range.Row & ":" & _Range.Column & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0))
+                            _Log.WriteLine("error" & Me.num & objectStr & "." & propertyName & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0) & " ; " & objectStr & "." & obj_cell.Row & ":" & obj_cell.Column & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0))
                             Return flag
                         End If
                     Next
@@ -154,8 +154,8 @@ Partial Public Class CSFEXCEL2013
                     ' In the single-cell case, finding no matching shape returns False without
                     ' writing a log line.
                     For j = 1 To _ex.Workbooks(sTemp).Sheets(Me.sheetName).shapes.count
-                        If _ex.Workbooks(sTemp).Sheets(Me.sheetName).shapes(j).TopLeftCell = _Range And _
-                            _ex.Workbooks(sTemp).Sheets(Me.sheetName).shapes(j).BottomRightCell = _Range Then
+                        If _ex.Workbooks(sTemp).Sheets(Me.sheetName).shapes(j).TopLeftCell.Address = _Range.Address And _
+                            _ex.Workbooks(sTemp).Sheets(Me.sheetName).shapes(j).BottomRightCell.Address = _Range.Address Then
                             flag = True
                             _Log.WriteLine(Me.num & objectStr & "." & propertyName & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0) & " ; " & objectStr & "." & propertyName & "=" & utility.get_obj_attribute_txt("item_exel", "has_image", 0))
                             Return flag

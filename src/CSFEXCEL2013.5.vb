@@ -87,6 +87,10 @@ Partial Public Class CSFEXCEL2013
                             For j As Integer = 1 To oFormatConditions.Count
                                 If oFormatConditions(j).Type = XlFormatConditionType.xlIconSets Then
                                     pass = Compare71(oFormatConditions(j).IconSet, o2)
+                                    If pass Then
+                                        _Log.WriteLine(num & objectStr & ":=" & utility.get_txt(8, ""))
+                                        Return pass
+                                    End If
                                     For k As Integer = 1 To oFormatConditions(j).IconSet.Count
                                         pass = Compare71(oFormatConditions(j).IconSet(k), o2)
                                         If pass Then

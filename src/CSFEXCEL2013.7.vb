@@ -122,16 +122,20 @@ Partial Public Class CSFEXCEL2013
         For i As Integer = 0 To 999999
         Next
 
-        ' If one delete fails, the exception is swallowed and the remaining copies are not
+        ' If one delete fails, the exception is swallowed and the remaining copies are still
         ' deleted.
         Try
             System.IO.File.Delete(_tag_file)
-            For i As Integer = 0 To sFilecopy.Length - 1
-                System.IO.File.Delete(_sXlsxPath & "\" & sFilecopy(i))
-            Next
         Catch ex As Exception
 
         End Try
+        For i As Integer = 0 To sFilecopy.Length - 1
+            Try
+                System.IO.File.Delete(_sXlsxPath & "\" & sFilecopy(i))
+            Catch ex As Exception
+
+            End Try
+        Next
     End Sub
 
     Public Sub chgProgressText()

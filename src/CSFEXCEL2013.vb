@@ -109,15 +109,16 @@ Partial Public Class CSFEXCEL2013
             Return _sXlsxFile
         End Get
         Set(ByVal Value As String)
-            ' Assigning a new student file list resets both totals and closes open workbooks, so
-            ' set it before each execScore.
+            ' Assigning a new student file list resets both totals, the history and the feedback
+            ' and closes open workbooks, so set it before each execScore.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             If Not _ex Is Nothing Then
                 closeWorkbook()
             End If
             If Not _ScoreHistory Is Nothing Then
-                Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sXlsxFile = Value
         End Set
@@ -274,9 +275,8 @@ Partial Public Class CSFEXCEL2013
                 errMsg = errMsg.Replace("<1>", _StrScore(5))
                 errMsg = errMsg.Replace("<2>", _StrScore(7))
 
-                icurrent = utility.set_data("評分" & num, "評分中", 0, True, msg_dt)
-
                 num = "第" & _StrScore(1).Trim & "題:"
+                icurrent = utility.set_data("評分" & num, "評分中", 0, True, msg_dt)
                 thisScore = _StrScore(2).Trim
                 compare = _StrScore(3).Trim  '評分方式
                 sheetType = _StrScore(4).Trim ' 表單種類
@@ -411,7 +411,7 @@ Partial Public Class CSFEXCEL2013
                             Dim al As Object = getObject(1, 0)
                             Dim ar As Object = getObject(2, 0)
 
-                            result2 = Compare2(al, ar, origin, booleanFlag)
+                            result2 = Compare15(al, ar, origin, booleanFlag)
                         Else
                             Dim i As Integer = getCells(cellAddress)
                             For j As Integer = 1 To i

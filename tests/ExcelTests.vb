@@ -10,6 +10,8 @@ Public Class ExcelTests
         "<Cell Address=""C1"" Value=""a"" Text=""a"" NumberFormat=""0.00""/><Cell Address=""C2"" Value=""a"" Text=""a"" NumberFormat=""0.00""/>" &
         "<Cell Address=""D1""><FormatConditions><FormatCondition Type=""2"" Formula1=""=A1&gt;5""/></FormatConditions></Cell>" &
         "<Cell Address=""D2""><FormatConditions><FormatCondition Type=""1"" Formula1=""=4""/></FormatConditions></Cell>" &
+        "<Cell Address=""D3""><FormatConditions><FormatCondition Type=""6"" ID=""5""><IconSet ID=""5""><Icon ID=""1""/></IconSet></FormatCondition></FormatConditions></Cell>" &
+        "<Cell Address=""AA1"" Value=""p"" Text=""p""/><Cell Address=""AB2"" Value=""q"" Text=""q""/>" &
         "<Shapes><Shape AlternativeText=""Sales chart"" TopLeftCell=""C3"" BottomRightCell=""E8"" Type=""3""><Chart>" &
         "<SeriesCollection><Series><Values Array=""True""><i Value=""1""/><i Value=""2""/></Values><XValues Array=""True""><i Value=""1""/><i Value=""2""/><i Value=""3""/></XValues>" &
         "<Points><Point HasDataLabel=""True""><DataLabel Text=""1""/></Point></Points></Series></SeriesCollection>" &
@@ -19,7 +21,7 @@ Public Class ExcelTests
         "</Sheet><Sheet Name=""S2"" HasPassword=""False""/></Sheets></Workbook>"
 
     ''' <summary>
-    ''' The candidate's workbook: A1 differs in case, B1 by 0.3, A2 and C2 in text, A2 in its number
+    ''' The candidate's workbook: A1 differs in case, B1 by 0.3, A2, C2 and AB2 in text, A2 in its number
     ''' format and boldness, D2's condition in its formula, the arrow by a row, the chart in its
     ''' second category and its XValues; its sheet has a password.
     ''' </summary>
@@ -27,7 +29,7 @@ Public Class ExcelTests
         Replace("""x""", """y""").Replace("<Cell Address=""C2"" Value=""a"" Text=""a""", "<Cell Address=""C2"" Value=""b"" Text=""b""").
         Replace("=4", "=3").Replace("TopLeftCell=""A1"" BottomRightCell=""A1""", "TopLeftCell=""A2"" BottomRightCell=""A2""").
         Replace("NumberFormat=""0.0""><Font Bold=""True""/>", "NumberFormat=""0.00""><Font Bold=""False""/>").
-        Replace("""Feb""", """Mar""").Replace("<i Value=""3""/>", "").Replace("<Sheet Name=""S1"">", "<Sheet Name=""S1"" HasPassword=""True"" Password=""pw"">")
+        Replace("""Feb""", """Mar""").Replace("""q""", """r""").Replace("<i Value=""3""/>", "").Replace("<Sheet Name=""S1"">", "<Sheet Name=""S1"" HasPassword=""True"" Password=""pw"">")
 
     Public Sub New()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -75,6 +77,20 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
+    Public Sub A_second_candidate_on_the_same_grader_is_graded_afresh()
+        Dim exam As New Exam("book.xls_", Answer, "book.xlsx", Candidate,
+            "1|1|5|1|1|S1|A1|cell,Font|Bold",
+            "1|2|0|1|1|S1|A2|cell|Text")
+        Dim grader = Grade(exam)
+        grader.Close()
+        grader.sXlsxFile = "book.xlsx"
+        grader.execScore()
+        grader.Close()
+        Assert.Equal(5, grader.Score)
+        Assert.Equal("第1題:設定正確，得5分" & vbCrLf, grader.outputStr)
+    End Sub
+
+    <Fact>
     Public Sub A_missing_candidate_file_ends_grading_with_its_message_and_Close_keeps_the_other_workbook()
         Dim exam As New Exam("book.xls_", Answer, "book.xlsx", Candidate, "1|1|5|1|1|S1|A1|cell|Text")
         Dim grader = Grade(exam, "a.xlsx,book.xlsx")
@@ -106,8 +122,11 @@ Public Class ExcelTests
             "1|7|5|2|1|S1|A1|cell|Text|tot|compare_origion",
             "1|8|5|1|1|S1|A2|cell|NumberFormat",
             "1|9|5|1|1|S1|A1:B1|cell,Font|Bold|All",
-            "1|10|5|1|1|S1|A1:A2|cell,Font|Bold|All"))
-        Assert.Equal("1,4,6,7,8,10", TestFiles.Failed(grader.outputStr))
+            "1|10|5|1|1|S1|A1:A2|cell,Font|Bold|All",
+            "1|11|5|2|1|S1|A1|cell|Text|q^|Not",
+            "1|12|5|1|1|S1|Z1:AA1|cell|Text",
+            "1|13|5|1|1|S1|AA1:AB2|cell|Text"))
+        Assert.Equal("1,4,6,7,8,10,13", TestFiles.Failed(grader.outputStr))
     End Sub
 
     <Fact>
@@ -141,7 +160,12 @@ Public Class ExcelTests
             "1|26|5|13|1|S1|x|shape,sales,Chart|CategoryNames|2",
             "1|27|5|14|1|S1|x|shape,sales,Chart|x",
             "1|28|5|14|1|S1|x|shape,arrow|x",
-            "1|29|5|9|1|S2|x|sheet|x|pw"))
-        Assert.Equal("2,4,6,8,10,12,14,16,18,20,22,24,26,28,29", TestFiles.Failed(grader.outputStr))
+            "1|29|5|9|1|S2|x|sheet|x|pw",
+            "1|30|5|3|1|S1|G1|cell|has_image",
+            "1|31|5|3|1|S1|F1|cell|has_image",
+            "1|32|5|3|1|S1|B1:B1|cell|has_data",
+            "1|33|5|15|1|S1|A1|cell|Text|tot^to",
+            "1|34|5|7|1|S1|D3|cell,format_icon_condition1|x|x|x|ID"))
+        Assert.Equal("2,4,6,8,10,12,14,16,18,20,22,24,26,28,29,31,33", TestFiles.Failed(grader.outputStr))
     End Sub
 End Class
