@@ -212,7 +212,8 @@ Partial Public Class CSFPPT2013
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
             Compare4 = False
-
+            If srImage IsNot Nothing Then srImage.Close()
+            If srFile IsNot Nothing Then srFile.Close()
         End Try
 
     End Function

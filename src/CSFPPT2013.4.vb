@@ -89,8 +89,9 @@ Partial Public Class CSFPPT2013
                 Return False
             End If
         Catch ex As Exception
-            ' An exception here logs nothing, and the function returns False by default.
+            ' An exception is logged, and the function returns False by default.
             Dim sMsg As String = ex.Message
+            _Log.WriteLine(num & " error =>" & sMsg)
         Finally
             Dim k As Integer = 0
             k = objApp_Excel.Workbooks.Count

@@ -67,8 +67,9 @@ Partial Public Class CSFPPT2013
         End Try
     End Function
     ''' <summary>
-    ''' Needs an exact, case-insensitive AlternativeText match, with no trimming. Any exception
-    ''' stops the whole search and returns Nothing, so a failure cannot be told apart from no match.
+    ''' Needs an exact, case-insensitive AlternativeText match, with no trimming. Only groups are
+    ''' searched. Any exception stops the whole search and returns Nothing, so a failure cannot be
+    ''' told apart from no match.
     ''' </summary>
     Public Function getShape_from_group(fileName As String, sIndex As Integer, sText As String) As Object
         Dim shTmp As Object = Nothing
@@ -77,12 +78,14 @@ Partial Public Class CSFPPT2013
             i = 0
             If sIndex > 0 Then
                 For i = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes.Count
-                    For k = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems.Count
-                        If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k).AlternativeText.ToLower() = sText.ToLower() Then
-                            shTmp = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k)
-                            Return shTmp
-                        End If
-                    Next
+                    If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).Type = MsoShapeType.msoGroup Then
+                        For k = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems.Count
+                            If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k).AlternativeText.ToLower() = sText.ToLower() Then
+                                shTmp = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k)
+                                Return shTmp
+                            End If
+                        Next
+                    End If
                 Next
             End If
         Catch ex As Exception
@@ -98,14 +101,16 @@ Partial Public Class CSFPPT2013
             i = 0
             If sIndex > 0 Then
                 For i = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes.Count
-                    For k = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems.Count
-                        If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k).HasTextFrame Then
-                            If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k).TextFrame.TextRange.Text.Trim().ToLower().IndexOf(sText.ToLower()) > -1 Then
-                                shTmp = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k)
-                                Return shTmp
+                    If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).Type = MsoShapeType.msoGroup Then
+                        For k = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems.Count
+                            If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k).HasTextFrame Then
+                                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k).TextFrame.TextRange.Text.Trim().ToLower().IndexOf(sText.ToLower()) > -1 Then
+                                    shTmp = _pt.Presentations(Convert.ToInt32(fileName)).Slides(sIndex).Shapes(i).GroupItems(k)
+                                    Return shTmp
+                                End If
                             End If
-                        End If
-                    Next
+                        Next
+                    End If
                 Next
             End If
         Catch ex As Exception

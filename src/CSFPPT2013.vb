@@ -65,13 +65,14 @@ Partial Public Class CSFPPT2013
             Return _sPptxFile
         End Get
         Set(ByVal value As String)
-            ' Assigning a new student file resets both totals.
+            ' Assigning a new student file resets both totals, the history and the feedback.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
             If Not _pt Is Nothing Then
             End If
             If Not _ScoreHistory Is Nothing Then
-                Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
             _sPptxFile = value
         End Set
@@ -179,187 +180,192 @@ Partial Public Class CSFPPT2013
         sFile = _sPptxFile.Split(",")
         sFilecopy = _sPptxFile.Split(",")
         Dim retData As Integer = -1
-        ' Before each student file is opened, a copy is saved under a changed extension. For
-        ' example, "s1.pptx" is copied to "s1.abcd" and "t.thmx" to "t.abcf". An existing copy is
-        ' overwritten.
-        For i = 0 To sFile.Length - 1
-            If System.IO.File.Exists(_sPptxPath & "\" & sFile(i)) Then
-                sFilecopy(i) = sFilecopy(i).Replace(".pptx", ".abcd")
-                sFilecopy(i) = sFilecopy(i).Replace(".pptm", ".abcd")
-                sFilecopy(i) = sFilecopy(i).Replace(".potx", ".abce")
-                sFilecopy(i) = sFilecopy(i).Replace(".thmx", ".abcf")
-                retData = set_data("開啟學生做答檔", "開啟中", 0, True, msg_dt)
-                System.IO.File.Copy(_sPptxPath & "\" & sFile(i), _sPptxPath & "\" & sFilecopy(i), True)
-                _pt.Presentations.Open(_sPptxPath & "\" & sFile(i), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
-                set_data("開啟學生做答檔", "開啟成功", retData, False, msg_dt)
-            Else
-                ' A missing student file stops grading. The last decoded answer is closed and its
-                ' file deleted, and outputStr holds the not-found message instead of feedback.
-                fileID1 = _pt.Presentations(_fileCount).FullName
-                set_data("開啟學生做答檔", "開啟失敗", retData, False, msg_dt)
-                _pt.Presentations(_fileCount).Close()
-                If System.IO.File.Exists(fileID1) Then
-                    System.IO.File.Delete(fileID1)
-                End If
-                _outputStr = sFile(i) & " is not found"
-                Exit Sub
-            End If
-        Next
-        i3 = 0
-        Dim aa As String
-        rsa = New anw
-        rsa.SrcFile = _ansFile
-        If Not progress Is Nothing Then
-            progress.Maximum = GetTotalLines(_ansFile)
-            progress.Value = 0
-        End If
-        Do
-            aa = rdr.ReadLine
-            i3 += 1
-            If Not progress Is Nothing Then
-                progress.Value = i3
-            End If
-            ' Grading stops at the first empty line or at the end of the key file.
-            If aa = "" Or aa Is Nothing Then
-                Exit Do
-            End If
-            l_ret = rsa.get_ans_data(i3)
-            If l_ret Is Nothing Then
-                Exit Do
-            End If
-            If l_ret = "" Then
-                Exit Do
-            End If
-            ' Field layout is: 0 error code, 1 item number, 2 points, 3 compare kind, 4 object
-            ' index, 5 object type, 6 data, 7 property, and 8 a number for some kinds. When
-            ' several files are graded, the last field names the file.
-            _StrScore = l_ret.Split("|")
-            ' An entry may span several lines of the key. Skipping rsa.lines keeps the line
-            ' counter aligned with get_ans_data.
-            i3 = i3 + rsa.lines
-
-            ' Only lines containing "|" are graded.
-            If l_ret.IndexOf("|") <> -1 Then
-                _pt.WindowState = PPT.PpWindowState.ppWindowMinimized
-                errMsg = get_err_txt(_StrScore(0))
-                errMsg = errMsg.Replace("<1>", _StrScore(5))
-                Try
-                    ' Field 7 may be absent. In that case "<2>" stays in the message.
-                    errMsg = errMsg.Replace("<2>", _StrScore(7))
-                Catch ex As Exception
-
-                End Try
-                retData = set_data("評分" & num, "評分中", 0, True, msg_dt)
-                num = "第" & _StrScore(1).Trim & "題:"
-                thisScore = _StrScore(2).Trim
-                compare = _StrScore(3).Trim
-                objIndex = _StrScore(4).Trim
-                objType = _StrScore(5).Trim
-                objData = _StrScore(6).Trim
-                propertyName = getPropertyName(_StrScore(7).Trim())
-                If _fileCount > 1 Then
-                    _currentFile = _StrScore(_StrScore.Length - 1)
-                End If
-                ' Error text starting with an apostrophe marks an item that is not graded. Such
-                ' items get no history entry, no possible points and no feedback.
-                If errMsg.Substring(0, 1) = "'" Then
+        ' The log and the key file are closed however grading ends.
+        Try
+            ' Before each student file is opened, a copy is saved under a changed extension. For
+            ' example, "s1.pptx" is copied to "s1.abcd" and "t.thmx" to "t.abcf". An existing copy
+            ' is overwritten.
+            For i = 0 To sFile.Length - 1
+                If System.IO.File.Exists(_sPptxPath & "\" & sFile(i)) Then
+                    sFilecopy(i) = sFilecopy(i).Replace(".pptx", ".abcd")
+                    sFilecopy(i) = sFilecopy(i).Replace(".pptm", ".abcd")
+                    sFilecopy(i) = sFilecopy(i).Replace(".potx", ".abce")
+                    sFilecopy(i) = sFilecopy(i).Replace(".thmx", ".abcf")
+                    retData = set_data("開啟學生做答檔", "開啟中", 0, True, msg_dt)
+                    System.IO.File.Copy(_sPptxPath & "\" & sFile(i), _sPptxPath & "\" & sFilecopy(i), True)
+                    _pt.Presentations.Open(_sPptxPath & "\" & sFile(i), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
+                    set_data("開啟學生做答檔", "開啟成功", retData, False, msg_dt)
                 Else
-                    Select Case compare
-                        Case "1", "12"
-                            If compare = "1" Then
-                                ppt1 = getObject(get_ppt_index(1))
-                                ppt2 = getObject(get_ppt_index(2))
-                                retBl = Compare1(ppt1, ppt2)
-                            ElseIf compare = "12" Then
-                                ppt1 = getObject(get_ppt_index(3))
-                                ppt2 = getObject(get_ppt_index(4))
-                                retBl = Compare1(ppt1, ppt2)
-                            End If
-                        Case "3"
-                            ppt1 = getObject(2)
-                            retBl = Compare3(ppt1)
-                        Case "2", "8"
-                            ppt4 = getObject(get_ppt_index(1))
-                            ppt5 = getObject(get_ppt_index(2))
+                    ' A missing student file stops grading. The last decoded answer is closed and its
+                    ' file deleted, and outputStr holds the not-found message instead of feedback.
+                    fileID1 = _pt.Presentations(_fileCount).FullName
+                    set_data("開啟學生做答檔", "開啟失敗", retData, False, msg_dt)
+                    _pt.Presentations(_fileCount).Close()
+                    If System.IO.File.Exists(fileID1) Then
+                        System.IO.File.Delete(fileID1)
+                    End If
+                    _outputStr = sFile(i) & " is not found"
+                    Exit Sub
+                End If
+            Next
+            i3 = 0
+            Dim aa As String
+            rsa = New anw
+            rsa.SrcFile = _ansFile
+            If Not progress Is Nothing Then
+                progress.Maximum = GetTotalLines(_ansFile)
+                progress.Value = 0
+            End If
+            Do
+                aa = rdr.ReadLine
+                i3 += 1
+                If Not progress Is Nothing Then
+                    progress.Value = i3
+                End If
+                ' Grading stops at the first empty line or at the end of the key file.
+                If aa = "" Or aa Is Nothing Then
+                    Exit Do
+                End If
+                l_ret = rsa.get_ans_data(i3)
+                If l_ret Is Nothing Then
+                    Exit Do
+                End If
+                If l_ret = "" Then
+                    Exit Do
+                End If
+                ' Field layout is: 0 error code, 1 item number, 2 points, 3 compare kind, 4 object
+                ' index, 5 object type, 6 data, 7 property, and 8 a number for some kinds. When
+                ' several files are graded, the last field names the file.
+                _StrScore = l_ret.Split("|")
+                ' An entry may span several lines of the key. Skipping rsa.lines keeps the line
+                ' counter aligned with get_ans_data.
+                i3 = i3 + rsa.lines
 
-                            retDouble = Convert.ToDouble(_StrScore(8).Trim)
-                            retBl = Compare2(ppt4, ppt5, retDouble)
-                        Case "4"
-                            If _pt.Presentations.Count = 2 Then
-                                retBl = Compare4(objIndex, objType)
-                            Else
-                            End If
-                        Case "5"
-                            retBl = Compare5(objType)
-                        Case "6"
-                            ppt1 = getObject(1)
-                            ppt2 = getObject(2)
-                            retBl = Compare6(ppt1, ppt2)
-                        Case "7"
-                            Dim objFile1 As String = _aPptxPath & "\" & objType
-                            Dim objFile2 As String = _sPptxPath & "\" & objType
-                            retBl = Compare7(objFile1, objFile2)
-                        Case "9"
-                            Dim objFile1 As String = _aPptxPath & "\" & objType
-                            Dim objFile2 As String = _sPptxPath & "\" & objType
-                            retBl = Compare9(objFile1, objFile2)
-                        Case "10"
-                            ' Kind 10 passes only when the object is not found.
-                            Dim obj As Object = getObject(2)
-                            If Not obj Is Nothing Then
-                                retBl = False
-                                _Log.WriteLine(num & objType & "error,because " & obj.Name.ToString & " is found.")
-                            Else
-                                retBl = True
-                                _Log.WriteLine(num & objType & ".is correct.")
-                            End If
-                        Case "11"
-                            ' Kind 11 always checks presentation 2.
-                            retBl = Compare11(2, _StrScore(8).Trim)
-                        Case "13"
-                            retBl = Compare13()
-                        Case "14"
-                            retBl = Compare14()
-                    End Select
-                    Dim rb As Boolean
-                    set_data("評分第" & num & "題", "評分完成", retData, False, msg_dt)
-                    addScoreHistory(num, retBl.ToString())
-                    ' Possible points grow for every graded item, whether it passed or not.
-                    _eScore += Convert.ToInt32(thisScore)
-                    rb = False
-                    ' A positive-point item earns its points only if every zero-point item
-                    ' directly before it passed. The walk goes backwards from the previous entry
-                    ' and stops at the first entry with nonzero points. Example: entries
-                    ' "3,True,0", "4,False,0", "5,True,5" give item 5 nothing because item 4
-                    ' failed.
-                    If retBl = True And Convert.ToInt32(thisScore) > 0 Then
-                        rb = True
-                        If _ScoreHistory.Length > 1 Then
-                            For j As Integer = _ScoreHistory.Length - 2 To 0 Step -1
-                                Dim sa() As String = _ScoreHistory(j).Split(",")
-                                If sa(2) = "0" Then
-                                    If sa(1).ToLower = "false" Then
-                                        rb = False
+                ' Only lines containing "|" are graded.
+                If l_ret.IndexOf("|") <> -1 Then
+                    _pt.WindowState = PPT.PpWindowState.ppWindowMinimized
+                    errMsg = get_err_txt(_StrScore(0))
+                    errMsg = errMsg.Replace("<1>", _StrScore(5))
+                    Try
+                        ' Field 7 may be absent. In that case "<2>" stays in the message.
+                        errMsg = errMsg.Replace("<2>", _StrScore(7))
+                    Catch ex As Exception
+
+                    End Try
+                    num = "第" & _StrScore(1).Trim & "題:"
+                    retData = set_data("評分" & num, "評分中", 0, True, msg_dt)
+                    thisScore = _StrScore(2).Trim
+                    compare = _StrScore(3).Trim
+                    objIndex = _StrScore(4).Trim
+                    objType = _StrScore(5).Trim
+                    objData = _StrScore(6).Trim
+                    propertyName = getPropertyName(If(_StrScore.Length > 7, _StrScore(7), "").Trim())
+                    If _fileCount > 1 Then
+                        _currentFile = _StrScore(_StrScore.Length - 1)
+                    End If
+                    ' Error text starting with an apostrophe marks an item that is not graded. Such
+                    ' items get no history entry, no possible points and no feedback.
+                    If errMsg.Substring(0, 1) = "'" Then
+                    Else
+                        Select Case compare
+                            Case "1", "12"
+                                If compare = "1" Then
+                                    ppt1 = getObject(get_ppt_index(1))
+                                    ppt2 = getObject(get_ppt_index(2))
+                                    retBl = Compare1(ppt1, ppt2)
+                                ElseIf compare = "12" Then
+                                    ppt1 = getObject(get_ppt_index(3))
+                                    ppt2 = getObject(get_ppt_index(4))
+                                    retBl = Compare1(ppt1, ppt2)
+                                End If
+                            Case "3"
+                                ppt1 = getObject(2)
+                                retBl = Compare3(ppt1)
+                            Case "2", "8"
+                                ppt4 = getObject(get_ppt_index(1))
+                                ppt5 = getObject(get_ppt_index(2))
+
+                                retDouble = Convert.ToDouble(_StrScore(8).Trim)
+                                retBl = Compare2(ppt4, ppt5, retDouble)
+                            Case "4"
+                                If _pt.Presentations.Count = 2 Then
+                                    retBl = Compare4(objIndex, objType)
+                                Else
+                                    retBl = False
+                                End If
+                            Case "5"
+                                retBl = Compare5(objType)
+                            Case "6"
+                                ppt1 = getObject(1)
+                                ppt2 = getObject(2)
+                                retBl = Compare6(ppt1, ppt2)
+                            Case "7"
+                                Dim objFile1 As String = _aPptxPath & "\" & objType
+                                Dim objFile2 As String = _sPptxPath & "\" & objType
+                                retBl = Compare7(objFile1, objFile2)
+                            Case "9"
+                                Dim objFile1 As String = _aPptxPath & "\" & objType
+                                Dim objFile2 As String = _sPptxPath & "\" & objType
+                                retBl = Compare9(objFile1, objFile2)
+                            Case "10"
+                                ' Kind 10 passes only when the object is not found.
+                                Dim obj As Object = getObject(2)
+                                If Not obj Is Nothing Then
+                                    retBl = False
+                                    _Log.WriteLine(num & objType & "error,because " & obj.Name.ToString & " is found.")
+                                Else
+                                    retBl = True
+                                    _Log.WriteLine(num & objType & ".is correct.")
+                                End If
+                            Case "11"
+                                ' Kind 11 always checks presentation 2.
+                                retBl = Compare11(2, _StrScore(8).Trim)
+                            Case "13"
+                                retBl = Compare13()
+                            Case "14"
+                                retBl = Compare14()
+                        End Select
+                        Dim rb As Boolean
+                        set_data("評分第" & num & "題", "評分完成", retData, False, msg_dt)
+                        addScoreHistory(num, retBl.ToString())
+                        ' Possible points grow for every graded item, whether it passed or not.
+                        _eScore += Convert.ToInt32(thisScore)
+                        rb = False
+                        ' A positive-point item earns its points only if every zero-point item
+                        ' directly before it passed. The walk goes backwards from the previous entry
+                        ' and stops at the first entry with nonzero points. Example: entries
+                        ' "3,True,0", "4,False,0", "5,True,5" give item 5 nothing because item 4
+                        ' failed.
+                        If retBl = True And Convert.ToInt32(thisScore) > 0 Then
+                            rb = True
+                            If _ScoreHistory.Length > 1 Then
+                                For j As Integer = _ScoreHistory.Length - 2 To 0 Step -1
+                                    Dim sa() As String = _ScoreHistory(j).Split(",")
+                                    If sa(2) = "0" Then
+                                        If sa(1).ToLower = "false" Then
+                                            rb = False
+                                            Exit For
+                                        End If
+                                    Else
                                         Exit For
                                     End If
-                                Else
-                                    Exit For
-                                End If
-                            Next
+                                Next
+                            End If
+                        End If
+                        ' Zero-point items never add feedback or score.
+                        If rb = True And Convert.ToInt32(thisScore) > 0 Then
+                            _Score += Convert.ToInt32(thisScore)
+                            _outputStr += num & get_txt(6, thisScore) & ControlChars.NewLine
+                        ElseIf rb = False And Convert.ToInt32(thisScore) > 0 Then
+                            _outputStr += num & errMsg & ControlChars.NewLine
                         End If
                     End If
-                    ' Zero-point items never add feedback or score.
-                    If rb = True And Convert.ToInt32(thisScore) > 0 Then
-                        _Score += Convert.ToInt32(thisScore)
-                        _outputStr += num & get_txt(6, thisScore) & ControlChars.NewLine
-                    ElseIf rb = False And Convert.ToInt32(thisScore) > 0 Then
-                        _outputStr += num & errMsg & ControlChars.NewLine
-                    End If
                 End If
-            End If
-        Loop While (Not aa Is Nothing)
-        _Log.Close()
-        rdr.Close()
+            Loop While (Not aa Is Nothing)
+        Finally
+            _Log.Close()
+            rdr.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' The object a rule compares, from presentation fileIndex (as get_ppt_index gives it).

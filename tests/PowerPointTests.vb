@@ -22,8 +22,8 @@ Public Class PowerPointTests
         Thread.CurrentThread.CurrentCulture = New CultureInfo("zh-TW")
     End Sub
 
-    Private Shared Function Grade(ByVal exam As Exam, Optional ByVal candidateFiles As String = "show.pptx") As CSFPPT2013
-        Dim grader As New CSFPPT2013 With {.AppPath = exam.Folder, .AnsPath = exam.AnswerFolder & "\", .msg_dt = TestFiles.MessageTable(), .examin_number = "1"}
+    Private Shared Function Grade(ByVal exam As Exam, Optional ByVal candidateFiles As String = "show.pptx", Optional ByVal grader As CSFPPT2013 = Nothing) As CSFPPT2013
+        If grader Is Nothing Then grader = New CSFPPT2013 With {.AppPath = exam.Folder, .AnsPath = exam.AnswerFolder & "\", .msg_dt = TestFiles.MessageTable(), .examin_number = "1"}
         grader.aPptxPath = exam.AnswerFolder
         grader.aPptxFile = "show.ppt_"
         grader.sPptxPath = exam.CandidateFolder
@@ -46,6 +46,16 @@ Public Class PowerPointTests
     End Sub
 
     <Fact>
+    Public Sub A_second_candidate_on_the_same_grader_is_graded_afresh()
+        Dim exam As New Exam("show.ppt_", Answer, "show.pptx", Candidate,
+            "1|1|5|1|1|shape|logo|Name",
+            "1|2|0|1|1|shape,TextFrame,TextRange|title|Text")
+        Dim grader = Grade(exam, grader:=Grade(exam))
+        Assert.Equal(5, grader.Score)
+        Assert.Equal("第1題:設定正確，得5分" & vbCrLf, grader.outputStr)
+    End Sub
+
+    <Fact>
     Public Sub A_failed_zero_point_item_withholds_the_next_points()
         Dim grader = Grade(New Exam("show.ppt_", Answer, "show.pptx", Candidate,
             "1|1|0|1|1|shape,TextFrame,TextRange|title|Text",
@@ -60,10 +70,20 @@ Public Class PowerPointTests
         Dim grader = Grade(exam)
         Assert.Equal("show.pptx is not found", grader.outputStr)
         Assert.False(File.Exists(Path.Combine(exam.AnswerFolder, "show.xxxx")))
+        Assert.Contains("POWERPOINT 2013", File.ReadAllText(Path.Combine(exam.Folder, "wolog.log")))
         Dim second As New Exam("show.ppt_", Answer, "show.pptx", Candidate, "1|1|5|1|1|shape|logo|Name")
         Assert.Equal("b.pptx is not found", Grade(second, "show.pptx,b.pptx").outputStr)
         Assert.False(File.Exists(Path.Combine(second.AnswerFolder, "show.xxxx")))
         Assert.True(File.Exists(Path.Combine(second.CandidateFolder, "show.pptx")))
+    End Sub
+
+    <Fact>
+    Public Sub With_a_third_presentation_open_a_kind_4_item_fails()
+        Dim exam As New Exam("show.ppt_", Answer, "show.pptx", Candidate,
+            "1|1|5|1|1|shape|logo|Name",
+            "1|2|5|4|1|x|logo.png|x")
+        File.Copy(Path.Combine(exam.CandidateFolder, "show.pptx"), Path.Combine(exam.CandidateFolder, "b.pptx"))
+        Assert.Equal("2", TestFiles.Failed(Grade(exam, "show.pptx,b.pptx").outputStr))
     End Sub
 
     <Fact>
@@ -86,7 +106,8 @@ Public Class PowerPointTests
             "1|5|5|10|1|shape|ghost|x",
             "1|6|5|10|1|shape|badge|x",
             "1|7|5|11|1|x|x|ZOrderPosition|Logo,Title",
-            "1|8|5|11|1|x|x|ZOrderPosition|Title,Logo"))
+            "1|8|5|11|1|x|x|ZOrderPosition|Title,Logo",
+            "1|9|5|10|1|shape|ghost"))
         Assert.Equal("2,4,6,8", TestFiles.Failed(grader.outputStr))
     End Sub
 
@@ -121,9 +142,9 @@ Public Class PowerPointTests
         "<Shape Name=""LT"" AlternativeText=""lt"" HasTextFrame=""True""><TextFrame><TextRange Text=""layout title""/></TextFrame></Shape></Shapes></CustomLayout></CustomLayouts></SlideMaster>" &
         "<HandoutMaster><Shapes><Shape Name=""HM""/></Shapes></HandoutMaster><NotesMaster><Shapes><Shape Name=""NM""/></Shapes></NotesMaster>" &
         "<Slides><Slide SlideIndex=""1"" HasNotesPage=""True""><Shapes>" &
-        "<Shape Name=""Group 2"" AlternativeText=""group"" AutoShapeType=""-2"" HasTextFrame=""False"" HasChart=""False"" HasTable=""False""><GroupItems>" &
+        "<Shape Name=""Title 1"" Type=""14"" AlternativeText=""title"" AutoShapeType=""1"" HasTextFrame=""True"" HasChart=""False"" HasTable=""False""><TextFrame><TextRange Text=""Annual report""/></TextFrame></Shape>" &
+        "<Shape Name=""Group 2"" Type=""6"" AlternativeText=""group"" AutoShapeType=""-2"" HasTextFrame=""False"" HasChart=""False"" HasTable=""False""><GroupItems>" &
         "<Shape Name=""Star"" AlternativeText=""star"" HasTextFrame=""True""><TextFrame><TextRange Text=""Go""/></TextFrame></Shape></GroupItems></Shape>" &
-        "<Shape Name=""Title 1"" AlternativeText=""title"" AutoShapeType=""1"" HasTextFrame=""True"" HasChart=""False"" HasTable=""False""><TextFrame><TextRange Text=""Annual report""/></TextFrame></Shape>" &
         "<Shape Name=""Chart 3"" AlternativeText=""chart"" AutoShapeType=""-2"" HasTextFrame=""False"" HasChart=""True"" HasTable=""False""><Chart ChartType=""51""/></Shape>" &
         "<Shape Name=""Table 4"" AlternativeText=""table"" AutoShapeType=""-2"" HasTextFrame=""False"" HasChart=""False"" HasTable=""True""><Table>" &
         "<Rows><Row><Cells><Cell><Shape><TextFrame><TextRange Text=""Name""/></TextFrame></Shape></Cell></Cells></Row></Rows><Columns><Column/></Columns></Table></Shape>" &
@@ -132,7 +153,7 @@ Public Class PowerPointTests
         "<TimeLine><MainSequence><Effect EffectType=""10""><Shape Name=""Title 1""/><Timing Duration=""0.5""/></Effect></MainSequence></TimeLine>" &
         "</Slide></Slides></Presentation>"
 
-    ''' <summary>The group comes first: the group lookups read GroupItems of every shape before it.</summary>
+    ''' <summary>The title comes before the group: the group lookups pass over a shape that is no group.</summary>
     <Fact>
     Public Sub Each_lookup_kind_finds_its_object()
         Dim grader = Grade(New Exam("show.ppt_", Rich, "show.pptx", Rich.Replace("example.com", "example.org"),

@@ -13,6 +13,10 @@ Namespace Microsoft.Office.Core
         msoFalse = 0
     End Enum
 
+    Public Enum MsoShapeType
+        msoGroup = 6
+    End Enum
+
     ''' <summary>An element of an opened file, read and written through VB's late binding.</summary>
     Public Class OfficeObject
         Inherits DynamicObject
