@@ -65,14 +65,15 @@ Partial Public Class CSFWORD2013
             Return _sDocxFile
         End Get
         Set(ByVal Value As String)
-            ' Setting a new candidate file resets both scores and the score history.
+            ' Setting a new candidate file resets both scores, the score history and the feedback.
             _Score = 0
             _eScore = 0
+            _outputStr = ""
 
             If Not _wd Is Nothing Then
             End If
             If Not _ScoreHistory Is Nothing Then
-                Array.Clear(_ScoreHistory, 0, _ScoreHistory.Length - 1)
+                _ScoreHistory = Nothing
             End If
 
             _sDocxFile = Value
@@ -715,6 +716,8 @@ Partial Public Class CSFWORD2013
         Catch ex As Exception ' error produced
             _Log.WriteLine(num + " error =>" + ex.Message)
             b = False
+            If srAll2 IsNot Nothing Then srAll2.Close()
+            If srAll1 IsNot Nothing Then srAll1.Close()
         End Try
 
         Return b
@@ -724,12 +727,13 @@ Partial Public Class CSFWORD2013
 
         ' Entries from index 10 on are read until one is not an integer, and that index is
         ' returned. For example, integers at 10 to 12 and text at 13 return 13. With 10 or fewer
-        ' entries, 10 is returned.
+        ' entries, 10 is returned, and when every entry is an integer, the index past the last.
         Dim tmp_end As Integer = 10
         Dim tmp_start As Integer = 10
         For i = tmp_start To _StrScore.Length - 1
             Try
-                tmp_end = Convert.ToInt32(_StrScore(i))
+                Convert.ToInt32(_StrScore(i))
+                tmp_end = i + 1
             Catch ex As Exception
                 tmp_end = i
                 Exit For

@@ -61,6 +61,20 @@ Public Class WordTests
     End Sub
 
     <Fact>
+    Public Sub A_second_candidate_on_the_same_grader_is_graded_afresh()
+        Dim exam As New Exam("report.doc_", Answer, "report.docx", Candidate,
+            "1|1|5|1|x|paragraph,Range,Font|1|Bold",
+            "1|2|0|1|x|paragraph,Range|1|Text")
+        Dim grader = Grade(exam, "report.docx")
+        grader.Close()
+        grader.sDocxFile = "report.docx"
+        grader.execScore()
+        grader.Close()
+        Assert.Equal(5, grader.Score)
+        Assert.Equal("第1題:設定正確，得5分" & vbCrLf, grader.outputStr)
+    End Sub
+
+    <Fact>
     Public Sub A_failed_zero_point_item_withholds_the_next_points_and_apostrophe_items_are_skipped()
         Dim grader = Grade("1|1|0|1|x|paragraph,Range|1|Text",
                            "1|2|5|1|x|paragraph,Range|2|Text",
