@@ -54,29 +54,32 @@ Class utility
 
         Dim filectl As New FileStream(src, FileMode.Open, FileAccess.Read)
         Dim brRead As New BinaryReader(filectl)
-        ' CreateNew throws if a file already exists at tag.
-        Dim filech As New FileStream(tag, FileMode.CreateNew)
-        Dim brWrite As New BinaryWriter(filech)
-
-        brRead.BaseStream.Position = 0
-        ' src must hold at least two bytes, or ReadByte throws here, before the loop's handler.
-        btRead = brRead.ReadByte()
-        btRndKey = brRead.ReadByte()
-
-        brWrite.Write(btRead Xor btRndKey)
-
-        ' Only EndOfStreamException ends this loop. Finally closes both reader and writer, and
-        ' with them the streams.
+        Dim brWrite As BinaryWriter = Nothing
         Try
-            Do While True
-                btWrite = brRead.ReadByte()
-                btRead = btWrite Xor btRndKey
-                brWrite.Write(btRead)
-            Loop
-        Catch ex As EndOfStreamException
+            ' CreateNew throws if a file already exists at tag.
+            Dim filech As New FileStream(tag, FileMode.CreateNew)
+            brWrite = New BinaryWriter(filech)
+
+            brRead.BaseStream.Position = 0
+            ' src must hold at least two bytes, or ReadByte throws here to the caller.
+            btRead = brRead.ReadByte()
+            btRndKey = brRead.ReadByte()
+
+            brWrite.Write(btRead Xor btRndKey)
+
+            ' Only EndOfStreamException ends this loop. Finally closes both reader and writer, and
+            ' with them the streams, also when the target cannot be created or src is too short.
+            Try
+                Do While True
+                    btWrite = brRead.ReadByte()
+                    btRead = btWrite Xor btRndKey
+                    brWrite.Write(btRead)
+                Loop
+            Catch ex As EndOfStreamException
+            End Try
         Finally
             brRead.Close()
-            brWrite.Close()
+            If brWrite IsNot Nothing Then brWrite.Close()
         End Try
         Return tag
 
