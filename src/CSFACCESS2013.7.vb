@@ -166,7 +166,8 @@ Partial Public Class CSFACCESS2013
                 obj1 = getFrmControl(tmp, _StrScore(9))
                 obj2 = getFrmControl(tmp, _StrScore(10))
 
-                ' Both controls are tested before any of their members are read, and a missing one fails.
+                ' Both controls are tested before any of their members are read, and a missing one
+                ' fails.
                 If Not (obj1 Is Nothing) And Not (obj2 Is Nothing) Then
                     If propertyName = "Top" Then
                         If obj2.Top >= obj1.top + obj1.height Then
