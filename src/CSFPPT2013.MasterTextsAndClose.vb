@@ -7,11 +7,11 @@ Partial Public Class CSFPPT2013
 
 
     ''' <summary>
-    ''' fileName holds the 1-based index of an open presentation, not a path. sType picks the
+    ''' fileIndex holds the 1-based index of an open presentation. sType picks the
     ''' master: 0 title, -1 slide, -2 layouts, -3 handout. Returns the first shape whose text
     ''' contains sText, or Nothing when none matches or any call throws.
     ''' </summary>
-    Public Function getMasterTextObj(ByVal fileName As String, ByVal sType As Integer, ByVal sText As String) As Object
+    Public Function getMasterTextObj(ByVal fileIndex As String, ByVal sType As Integer, ByVal sText As String) As Object
         Dim obj As Object = Nothing
         Dim shtCou, shCou As Integer
         Dim masterObj, shes, shap As Object
@@ -23,8 +23,8 @@ Partial Public Class CSFPPT2013
             If sType = 0 Then 'TitleMaster shapes
                 ' TitleMaster is read only when HasTitleMaster is true, since not every
                 ' presentation has one.
-                If _pt.Presentations(Convert.ToInt32(fileName)).HasTitleMaster Then
-                    shes = _pt.Presentations(Convert.ToInt32(fileName))
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).HasTitleMaster Then
+                    shes = _pt.Presentations(Convert.ToInt32(fileIndex))
                     masterObj = shes.TitleMaster
                     ' PowerPoint collections are 1-based, so the loop runs from 1 to Count.
                     For shCou = 1 To masterObj.Shapes.Count
@@ -37,16 +37,16 @@ Partial Public Class CSFPPT2013
                     Next
                 End If
             ElseIf sType = -1 Then 'slide master shapes
-                For shCou = 1 To _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes.Count
-                    If _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(shCou).HasTextFrame Then
-                        If _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(shCou).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
-                            obj = _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(shCou)
+                For shCou = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes.Count
+                    If _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes(shCou).HasTextFrame Then
+                        If _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes(shCou).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
+                            obj = _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes(shCou)
                             Return obj
                         End If
                     End If
                 Next
             ElseIf sType = -2 Then 'layout slides shapes
-                shap = _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.CustomLayouts
+                shap = _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.CustomLayouts
                 For shCou = 1 To shap.count
                     ' Only the layout whose Name equals the last entry of _StrScore is searched,
                     ' so _StrScore must be set and non-empty.
@@ -72,16 +72,16 @@ Partial Public Class CSFPPT2013
                     End If
                 Next
             ElseIf sType = -3 Then 'HandoutMaster shapes
-                For shCou = 1 To _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes.Count
-                    If _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(shCou).HasTextFrame Then
+                For shCou = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes.Count
+                    If _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(shCou).HasTextFrame Then
                         If sText.Trim.StartsWith("master title") Then
-                            If _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(shCou).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
-                                obj = _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(shCou)
+                            If _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(shCou).TextFrame.TextRange.Text.Trim.ToLower.IndexOf(sText) > -1 Then
+                                obj = _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(shCou)
                                 Return obj
                             End If
                         Else
-                            If _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(shCou).TextFrame.TextRange.Text.Trim.IndexOf(sText) > -1 Then
-                                obj = _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(shCou)
+                            If _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(shCou).TextFrame.TextRange.Text.Trim.IndexOf(sText) > -1 Then
+                                obj = _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(shCou)
                                 Return obj
                             End If
                         End If

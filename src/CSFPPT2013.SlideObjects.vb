@@ -15,7 +15,7 @@ Partial Public Class CSFPPT2013
     ''' greater value. For example, values 3,5,4 pass because each later value is compared with 3
     ''' only. A name that finds no shape makes CallByName throw, which is logged and returns False.
     ''' </summary>
-    Public Function Compare11(ByVal fileName As String, ByVal txt As String) As Boolean
+    Public Function Compare11(ByVal fileIndex As String, ByVal txt As String) As Boolean
         Dim b As Boolean = True
         Try
             Dim shape_name() As String = txt.Split(",")
@@ -23,7 +23,7 @@ Partial Public Class CSFPPT2013
             Dim tempObj As Object
 
             For i As Integer = 0 To shape_name.Length - 1
-                tempObj = getShapeObjbyName(fileName, shape_name(i).ToString)
+                tempObj = getShapeObjbyName(fileIndex, shape_name(i).ToString)
                 If zpos = -1 Then
                     ' Only the first shape sets zpos. Later shapes never move it.
                     zpos = Convert.ToInt32(CallByName(tempObj, propertyName, CallType.Get).ToString)
@@ -151,16 +151,16 @@ Partial Public Class CSFPPT2013
         End Try
     End Function
     ''' <summary>
-    ''' fileName is a presentation index given as a number string, not a path. This returns the
+    ''' fileIndex is a presentation index given as a number string. This returns the
     ''' first hyperlink on slide objIndex whose display text contains txt, matched case-sensitively.
     ''' A slide index of zero or less gives Nothing.
     ''' </summary>
-    Public Function getHyperlinkObj(ByVal fileName As String, ByVal txt As String) As Object
+    Public Function getHyperlinkObj(ByVal fileIndex As String, ByVal txt As String) As Object
         Dim obj As Object = Nothing
         If Convert.ToInt32(objIndex) > 0 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Hyperlinks.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Hyperlinks(i).TextToDisplay.IndexOf(txt) > -1 Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Hyperlinks(i)
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Hyperlinks.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Hyperlinks(i).TextToDisplay.IndexOf(txt) > -1 Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Hyperlinks(i)
                     Exit For
                 End If
             Next
@@ -173,17 +173,17 @@ Partial Public Class CSFPPT2013
     ''' master. Any other value returns Nothing. The first shape whose name contains txt, ignoring
     ''' case, wins, so an empty txt matches the first shape.
     ''' </summary>
-    Public Function getShapeObjbyName(ByVal fileName As String, ByVal txt As String) As Object
+    Public Function getShapeObjbyName(ByVal fileIndex As String, ByVal txt As String) As Object
         Dim obj As Object = Nothing
         If Convert.ToInt32(objIndex) > 0 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i)
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i)
                     Exit For
                 End If
             Next
         ElseIf Convert.ToInt32(objIndex) = -2 Then
-            Dim slideMaster As Object = _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.CustomLayouts
+            Dim slideMaster As Object = _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.CustomLayouts
             For j As Integer = 1 To slideMaster.Count
                 If slideMaster(j).Name = _StrScore(_StrScore.Length - 1) Then
                     Dim shapeCount As Integer = slideMaster(j).Shapes.Count
@@ -196,23 +196,23 @@ Partial Public Class CSFPPT2013
                 End If
             Next
         ElseIf Convert.ToInt32(objIndex) = -3 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).HandoutMaster.Shapes(i)
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).HandoutMaster.Shapes(i)
                     Exit For
                 End If
             Next
         ElseIf Convert.ToInt32(objIndex) = -4 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).NotesMaster.Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).NotesMaster.Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).NotesMaster.Shapes(i)
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).NotesMaster.Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).NotesMaster.Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).NotesMaster.Shapes(i)
                     Exit For
                 End If
             Next
         ElseIf Convert.ToInt32(objIndex) = -1 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).SlideMaster.Shapes(i)
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes(i).Name.ToLower.IndexOf(txt.ToLower) > -1 Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).SlideMaster.Shapes(i)
                     Exit For
                 End If
             Next
@@ -224,16 +224,16 @@ Partial Public Class CSFPPT2013
     ''' When txt is "1", this takes the first chart on the slide. Otherwise the shape name must
     ''' equal txt exactly, including case. Any error gives Nothing.
     ''' </summary>
-    Public Function getChart(ByVal fileName As String, ByVal txt As String) As Object
+    Public Function getChart(ByVal fileIndex As String, ByVal txt As String) As Object
         Dim obj As Object = Nothing
         Try
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).HasChart Then
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).HasChart Then
                     If txt = "1" Then
-                        obj = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Chart
+                        obj = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Chart
                         Exit For
-                    ElseIf _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Name = txt Then
-                        obj = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Chart
+                    ElseIf _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Name = txt Then
+                        obj = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Chart
                         Exit For
                     End If
                 End If
@@ -248,15 +248,15 @@ Partial Public Class CSFPPT2013
     ''' txt is "columns,rows,top-left text". For example, "3,4,Name" finds a table with 3 columns, 4
     ''' rows and "Name" in cell (1,1). The cell text is trimmed but para(2) is not.
     ''' </summary>
-    Public Function getTable(ByVal fileName As String, ByVal txt As String) As Object
+    Public Function getTable(ByVal fileIndex As String, ByVal txt As String) As Object
         Dim obj As Object = Nothing
         Dim obj_tb As Object = Nothing
         Dim para() As String = txt.Split(",")
         Try
 
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).HasTable Then
-                    obj_tb = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Table
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).HasTable Then
+                    obj_tb = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).Table
                     If obj_tb.Rows.Count = Convert.ToInt32(para(1)) And obj_tb.Columns.Count = Convert.ToInt32(para(0)) Then
                         If obj_tb.Cell(1, 1).Shape.TextFrame.TextRange.Text.ToString.Trim = para(2) Then
                             obj = obj_tb
@@ -276,18 +276,18 @@ Partial Public Class CSFPPT2013
     ''' nth main-sequence effect on shape o. get_type 0 returns the effect, and any other value
     ''' returns its Timing. Errors are swallowed and give Nothing.
     ''' </summary>
-    Public Function getMainSequence(ByVal fileName As String, ByVal objIndex As Integer, ByVal o As Object, ByVal get_type As Integer, ByVal get_seq As Integer) As Object
+    Public Function getMainSequence(ByVal fileIndex As String, ByVal objIndex As Integer, ByVal o As Object, ByVal get_type As Integer, ByVal get_seq As Integer) As Object
         Dim ob As Object = Nothing
         Try
             Dim oName As String = o.name
             Dim mainCount As Integer = 1
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Item(i).Shape.Name = oName Then
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Item(i).Shape.Name = oName Then
                     If mainCount = get_seq Then
                         If get_type = 0 Then
-                            ob = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Item(i)
+                            ob = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Item(i)
                         Else
-                            ob = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Item(i).Timing
+                            ob = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).TimeLine.MainSequence.Item(i).Timing
                         End If
                         Exit For
                     Else
@@ -304,34 +304,34 @@ Partial Public Class CSFPPT2013
     ''' Matches shapes by alternative text, as a substring that ignores case. An objIndex of zero or
     ''' less goes to getMasterShapeObj.
     ''' </summary>
-    Public Function getShapeObj(ByVal fileName As String, ByVal txt As String) As Object '获取slide上shape 中的Object
+    Public Function getShapeObj(ByVal fileIndex As String, ByVal txt As String) As Object '获取slide上shape 中的Object
         Dim obj As Object = Nothing
         If Convert.ToInt32(objIndex) > 0 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).AlternativeText.ToLower.IndexOf(txt.ToLower) > -1 Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i)
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).AlternativeText.ToLower.IndexOf(txt.ToLower) > -1 Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i)
                     Exit For
                 End If
             Next
         Else
-            obj = getMasterShapeObj(fileName, txt, Convert.ToInt32(objIndex))
+            obj = getMasterShapeObj(fileIndex, txt, Convert.ToInt32(objIndex))
         End If
         Return obj
     End Function
-    Public Sub select_object(ByVal fileName As String, ByVal o As Object)
+    Public Sub select_object(ByVal fileIndex As String, ByVal o As Object)
         ' Slide selection works through a window, so the presentation's first window is activated
         ' before the slide is selected.
-        _pt.Presentations(Convert.ToInt32(fileName)).Windows(1).Activate()
-        _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Select() ' Select Slide 
+        _pt.Presentations(Convert.ToInt32(fileIndex)).Windows(1).Activate()
+        _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Select() ' Select Slide 
     End Sub
-    Public Function getAShapeObj(ByVal fileName As String, ByVal txt As String) As Object '通过类型寻找shape 
+    Public Function getAShapeObj(ByVal fileIndex As String, ByVal txt As String) As Object '通过类型寻找shape 
         Dim obj As Object = Nothing
         If Convert.ToInt32(objIndex) > 0 Then
-            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
+            For i As Integer = 1 To _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes.Count
                 ' With Option Strict Off, txt is converted for comparison with the numeric
                 ' AutoShapeType, so it must hold a number.
-                If _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i).AutoShapeType = txt Then
-                    obj = _pt.Presentations(Convert.ToInt32(fileName)).Slides(Convert.ToInt32(objIndex)).Shapes(i)
+                If _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i).AutoShapeType = txt Then
+                    obj = _pt.Presentations(Convert.ToInt32(fileIndex)).Slides(Convert.ToInt32(objIndex)).Shapes(i)
                     Exit For
                 End If
             Next
