@@ -194,30 +194,30 @@ Partial Public Class CSFACCESS2013
     End Function
 
     Public Function Compare17(ByVal o1 As Object, ByVal o2 As Object) As Boolean
-        Dim hasError As Boolean = False
+        Dim pass As Boolean = False
         Dim v1 As String = ""
         Dim v2 As String = ""
         Try
             v1 = o1.Properties(propertyName).Value.ToString.ToLower
             v2 = o2.Properties(propertyName).Value.ToString.ToLower
-            ' Returns True when the trimmed, lowercased values are equal, despite the variable's
-            ' name. Values are compared before trimming only in the log.
+            ' Returns True when the trimmed, lowercased values are equal. Values are compared
+            ' before trimming only in the log.
             If v1.Trim = v2.Trim Then
-                hasError = True
+                pass = True
                 _Log.WriteLine(num & objType & "." & propertyName & "=" & v1 & " ; " & objType & "." & propertyName & "=" & v2)
             Else
                 _Log.WriteLine("error" & num & objType & "." & propertyName & "=" & v1 & " ; " & objType & "." & propertyName & "=" & v2)
             End If
-            Return hasError
+            Return pass
         Catch ex As Exception
             ' The exception is logged and the function ends without a Return, so it yields False.
             _Log.WriteLine(num & " error =>" & ex.Message)
-            hasError = False
+            pass = False
         End Try
     End Function
 
     Public Function Compare26(ByVal o2 As Object) As Boolean
-        Dim hasError As Boolean = False
+        Dim pass As Boolean = False
         Dim v1 As String = ""
         Dim v2 As String = ""
         Dim ii As Integer
@@ -239,21 +239,21 @@ Partial Public Class CSFACCESS2013
                 ' An empty keyword, such as one left by a trailing comma, always counts as found
                 ' because IndexOf of an empty string returns 0.
                 If line.ToLower.IndexOf(value_arr(ii)) = -1 Then
-                    hasError = False
+                    pass = False
                     _Log.WriteLine("error" & num & objName & "設定錯誤，因為在" & propertyName & "屬性找不到" & value_arr(ii))
-                    Return hasError
+                    Return pass
                 End If
             Next
             ' The form is closed only on a pass with objType 9. acSavePrompt asks before saving
             ' any changes.
             If objType = 9 Then _ac2.DoCmd.Close(AcObjectType.acForm, objName, AcCloseSave.acSavePrompt)
-            hasError = True
+            pass = True
             _Log.WriteLine(num & objName & "設定正確")
-            Return hasError
+            Return pass
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
-            hasError = False
-            Return hasError
+            pass = False
+            Return pass
         End Try
     End Function
 End Class

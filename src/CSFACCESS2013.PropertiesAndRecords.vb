@@ -282,7 +282,7 @@ Partial Public Class CSFACCESS2013
         Try
 
             Dim itemField() As String = objSub.Split(",")
-            Dim itemVale() As String = objSubName.Split(",")
+            Dim itemValue() As String = objSubName.Split(",")
             Dim itemFields() As String = propertyName.Split(",")
 
             Dim strSQL As String = ""
@@ -299,12 +299,12 @@ Partial Public Class CSFACCESS2013
             '判斷輸入資料型態後組SQL字串
 
             For i As Integer = 0 To itemField.Length - 1
-                If chkInt(itemVale(i)) = True Then
-                    strSQL = strSQL & " and replace([" & itemField(i).ToString & "],' ','')=" & itemVale(i)
-                ElseIf itemVale(i).StartsWith("'") Then
-                    strSQL = strSQL & " and replace([" & itemField(i).ToString & "],' ','')=" & itemVale(i).Replace(" ", "").Trim & "'"
+                If chkInt(itemValue(i)) = True Then
+                    strSQL = strSQL & " and replace([" & itemField(i).ToString & "],' ','')=" & itemValue(i)
+                ElseIf itemValue(i).StartsWith("'") Then
+                    strSQL = strSQL & " and replace([" & itemField(i).ToString & "],' ','')=" & itemValue(i).Replace(" ", "").Trim & "'"
                 Else
-                    strSQL = strSQL & " and replace([" & itemField(i).ToString & "],' ','')='" & itemVale(i).Replace(" ", "").Trim.Replace("'", "''") & "'"
+                    strSQL = strSQL & " and replace([" & itemField(i).ToString & "],' ','')='" & itemValue(i).Replace(" ", "").Trim.Replace("'", "''") & "'"
                 End If
             Next
 

@@ -120,11 +120,11 @@ Exitfun:
         Try
             ' _StrScore(9) holds the tolerance here and must parse as a number. Otherwise the
             ' check fails through the Catch.
-            Dim ContentCount As Double = Convert.ToDouble(_StrScore(9))
+            Dim tolerance As Double = Convert.ToDouble(_StrScore(9))
             val1 = CallByName(o1, propertyName, CallType.Get).ToString.ToLower
             val2 = CallByName(o2, propertyName, CallType.Get).ToString.ToLower
-            Dim obj2_minus As Double = Convert.ToDouble(val2) - ContentCount
-            Dim obj2_sum As Double = Convert.ToDouble(val2) + ContentCount
+            Dim obj2_minus As Double = Convert.ToDouble(val2) - tolerance
+            Dim obj2_sum As Double = Convert.ToDouble(val2) + tolerance
             ' Passes when val1 lies within val2 ± tolerance, bounds included. With val2 = 10 and
             ' _StrScore(9) = 0.5, any value from 9.5 to 10.5 passes.
             If Convert.ToDouble(val1.Trim) >= obj2_minus And Convert.ToDouble(val1.Trim) <= obj2_sum Then

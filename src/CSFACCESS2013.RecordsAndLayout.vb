@@ -224,37 +224,37 @@ Partial Public Class CSFACCESS2013
 
             ' Both controls are read late-bound through the property named in propertyName. This
             ' lets one routine check Left, Top or any other numeric property.
-            Dim _bread As String = CallByName(T3, propertyName, CallType.Get).ToString.ToLower
-            Dim _ar As String = CallByName(o2, propertyName, CallType.Get).ToString.ToLower
-            Dim _brea As Double
+            Dim _baseValue As String = CallByName(T3, propertyName, CallType.Get).ToString.ToLower
+            Dim _value As String = CallByName(o2, propertyName, CallType.Get).ToString.ToLower
+            Dim _gap As Double
 
             ' When _StrScore(10) is "x", the gap is the reference control's own width
             ' (_StrScore(11) = "4") or height ("2") less 80 twips. Otherwise _StrScore(10) is the
             ' gap itself. With any other _StrScore(11) value, an "x" gap stays 0.
             If (_StrScore(10).ToLower = "x") Then
                 If (_StrScore(11) = "4") Then
-                    _brea = Convert.ToDouble(T3.width) - 80
+                    _gap = Convert.ToDouble(T3.width) - 80
                 ElseIf (_StrScore(11) = "2") Then
-                    _brea = Convert.ToDouble(T3.height) - 80
+                    _gap = Convert.ToDouble(T3.height) - 80
                 End If
             Else
-                _brea = Convert.ToDouble(_StrScore(10).ToLower)
+                _gap = Convert.ToDouble(_StrScore(10).ToLower)
             End If
             ' Example: T3.Left = 1000, Width = 500, "x" and "4" give a gap of 420, so o2.Left must
             ' be at least 1420. If _StrScore(11) is neither "4" nor "2", the threshold stays 0.
-            Dim _areO As Double
+            Dim _threshold As Double
             If (_StrScore(11) = "4") Then
-                _areO = _brea + Convert.ToDouble(_bread)
+                _threshold = _gap + Convert.ToDouble(_baseValue)
             ElseIf (_StrScore(11) = "2") Then
-                _areO = _brea + Convert.ToDouble(_bread)
+                _threshold = _gap + Convert.ToDouble(_baseValue)
             End If
-            If (Convert.ToDouble(_ar) >= _areO) Then
+            If (Convert.ToDouble(_value) >= _threshold) Then
                 flag = True
                 _Log.WriteLine(num + objName + "設定正確")
                 Return flag
             Else
                 flag = False
-                _Log.WriteLine("error" + num + objName + "，因為" & o2.name & "的位置必須大於" & _areO & ",目前是" & _ar)
+                _Log.WriteLine("error" + num + objName + "，因為" & o2.name & "的位置必須大於" & _threshold & ",目前是" & _value)
             End If
         Catch ex As Exception
             flag = False

@@ -123,41 +123,35 @@ Partial Public Class CSFEXCEL2013
         Compare10 = False
         Try
 
-            Dim NewfileName As String
-            Dim NewgroupName As String
+            Dim candidateFileName As String
+            Dim answerFileName As String
             Dim score As Boolean = False
             Dim localChartObject As Object
             Dim sourceChartObject As Object
-            Dim strSplit As String = ""
             Dim strSplitPoint() As String
-            NewfileName = _currentFile
+            candidateFileName = _currentFile
             ' The reference workbook's name is the candidate's name with every "xlsx" replaced by
             ' the last four characters of _tag_file, so "book.xlsx" with a tag ending "abcd" gives
             ' "book.abcd". Both workbooks must already be open in _ex, or the Catch logs the error
             ' and returns False.
-            NewgroupName = _currentFile.Replace("xlsx", _tag_file.Substring(_tag_file.Length - 4))
-            localChartObject = _ex.Workbooks.Item(NewfileName).Sheets.Item(sheetName).Shapes
-            sourceChartObject = _ex.Workbooks.Item(NewgroupName).Sheets.Item(sheetName).Shapes
-            strSplit = cellAddress
+            answerFileName = _currentFile.Replace("xlsx", _tag_file.Substring(_tag_file.Length - 4))
+            localChartObject = _ex.Workbooks.Item(candidateFileName).Sheets.Item(sheetName).Shapes
+            sourceChartObject = _ex.Workbooks.Item(answerFileName).Sheets.Item(sheetName).Shapes
             ' cellAddress holds two comma-separated parts. The number before the first colon of
             ' each part gives the minimum row and the minimum column, so "3:10,2:8" gives row 3
             ' and column 2.
-            strSplitPoint = strSplit.Split(",")
-            Dim localposition As String = strSplitPoint(0)
-            Dim locaCell As String = strSplitPoint(1)
+            strSplitPoint = cellAddress.Split(",")
 
             Dim localp As String() = strSplitPoint(0).Split(":")
             Dim locat As String() = strSplitPoint(1).Split(":")
-            Dim ystar As Integer = Convert.ToInt32(localp(0))
-            Dim Ystarx As Integer = Convert.ToInt32(localp(0))
-            Dim ystartx = Convert.ToInt32(locat(0))
-            Dim ystary = Convert.ToInt32(locat(0))
+            Dim minRow As Integer = Convert.ToInt32(localp(0))
+            Dim minColumn = Convert.ToInt32(locat(0))
 
             For Each chartobjcell In sourceChartObject
 
                 ' Only reference shapes whose top-left cell is at or beyond that row and column
                 ' are checked. All other shapes are ignored.
-                If (Convert.ToInt32(chartobjcell.TopLeftCell.Row) >= ystar) And (Convert.ToInt32(chartobjcell.TopLeftCell.Column) >= ystartx) Then
+                If (Convert.ToInt32(chartobjcell.TopLeftCell.Row) >= minRow) And (Convert.ToInt32(chartobjcell.TopLeftCell.Column) >= minColumn) Then
                     Dim celltext As String = CallByName(chartobjcell, propertyName, CallType.Get).ToString
                     score = False
                     For Each nchartobjectcell In localChartObject

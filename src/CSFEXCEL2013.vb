@@ -539,7 +539,7 @@ Partial Public Class CSFEXCEL2013
                         boolFlag = True
                         If _ScoreHistory.Length > 1 Then
                             For i As Integer = _ScoreHistory.Length - 2 To 0 Step -1
-                                Dim emptyAry() As String = _ScoreHistory(i).Split(",")
+                                Dim historyEntry() As String = _ScoreHistory(i).Split(",")
                                 ' A rule with positive points earns them only if every zero-point
                                 ' rule directly before it passed. The walk starts at the previous
                                 ' entry and stops at the first entry whose points field is not
@@ -547,8 +547,8 @@ Partial Public Class CSFEXCEL2013
                                 ' then 第3題: worth 5 passes; the walk reaches the False entry and
                                 ' 第3題: earns nothing. The check is a string match, so "0.0" counts
                                 ' as a scored entry.
-                                If emptyAry(2) = "0" Then
-                                    If emptyAry(1).ToLower() = "false" Then
+                                If historyEntry(2) = "0" Then
+                                    If historyEntry(1).ToLower() = "false" Then
                                         boolFlag = False
                                         Exit For
                                     End If

@@ -172,7 +172,7 @@ Partial Public Class CSFPPT2013
 
         Dim rdr As StreamReader = New StreamReader(_ansFile)
         Dim i3 As Integer = 0
-        Dim rsa As anw
+        Dim anw1 As anw
         ' The log is opened in append mode, so each session adds to earlier ones.
         _Log = New StreamWriter(AppPath & "\" & log_DebugLog, True)
         _Log.WriteLine("本次評分題號：POWERPOINT 2013 第 " & examin_number & "  題")
@@ -210,8 +210,8 @@ Partial Public Class CSFPPT2013
             Next
             i3 = 0
             Dim aa As String
-            rsa = New anw
-            rsa.SrcFile = _ansFile
+            anw1 = New anw
+            anw1.SrcFile = _ansFile
             If Not progress Is Nothing Then
                 progress.Maximum = GetTotalLines(_ansFile)
                 progress.Value = 0
@@ -226,7 +226,7 @@ Partial Public Class CSFPPT2013
                 If aa = "" Or aa Is Nothing Then
                     Exit Do
                 End If
-                l_ret = rsa.get_ans_data(i3)
+                l_ret = anw1.get_ans_data(i3)
                 If l_ret Is Nothing Then
                     Exit Do
                 End If
@@ -237,9 +237,9 @@ Partial Public Class CSFPPT2013
                 ' index, 5 object type, 6 data, 7 property, and 8 a number for some kinds. When
                 ' several files are graded, the last field names the file.
                 _StrScore = l_ret.Split("|")
-                ' An entry may span several lines of the key. Skipping rsa.lines keeps the line
+                ' An entry may span several lines of the key. Skipping anw1.lines keeps the line
                 ' counter aligned with get_ans_data.
-                i3 = i3 + rsa.lines
+                i3 = i3 + anw1.lines
 
                 ' Only lines containing "|" are graded.
                 If l_ret.IndexOf("|") <> -1 Then

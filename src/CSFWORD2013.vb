@@ -298,7 +298,7 @@ Partial Public Class CSFWORD2013
                             Case "14"
                                 result2 = Compare14(o1, o2)
                             Case "15"
-                                result2 = compare15(o2, _StrScore(9).Trim, _StrScore(10).Trim)
+                                result2 = Compare15(o2, _StrScore(9).Trim, _StrScore(10).Trim)
                         End Select
                         _go_next = result2 And _tmp_index <> -1
                         If _go_next And Not selfStep Then
@@ -315,9 +315,9 @@ Partial Public Class CSFWORD2013
                     If result2 And Convert.ToInt32(thisScore) > 0 Then
                         boolFlag = True
                         For i As Integer = _ScoreHistory.Length - 2 To 0 Step -1
-                            Dim emptyAry() As String = _ScoreHistory(i).Split(",")
-                            If emptyAry(2) = "0" Then
-                                If emptyAry(1).ToLower() = "false" Then
+                            Dim historyEntry() As String = _ScoreHistory(i).Split(",")
+                            If historyEntry(2) = "0" Then
+                                If historyEntry(1).ToLower() = "false" Then
                                     boolFlag = False
                                     Exit For
                                 End If
@@ -575,7 +575,7 @@ Partial Public Class CSFWORD2013
         End Try
     End Function
 
-    Public Function compare15(ByVal o1 As Object, ByVal txt As String, ByVal style_name As String) As Boolean
+    Public Function Compare15(ByVal o1 As Object, ByVal txt As String, ByVal style_name As String) As Boolean
         Dim b As Boolean = False
         Dim e As Exception
         Dim errMsg As String
