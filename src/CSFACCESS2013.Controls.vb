@@ -219,11 +219,9 @@ Partial Public Class CSFACCESS2013
     Public Function Compare26(ByVal o2 As Object) As Boolean
         Dim pass As Boolean = False
         Dim v1 As String = ""
-        Dim v2 As String = ""
         Dim ii As Integer
         Dim value_arr() As String
         Dim line As String
-        Dim line_arr() As String
         Try
             line = o2.Properties(propertyName).Value.ToString.ToLower
             v1 = _StrScore(9) '答案關鍵字1 
@@ -231,9 +229,6 @@ Partial Public Class CSFACCESS2013
             ' empty entry.
             If v1.IndexOf(",") = -1 Then v1 = v1 & ","
             value_arr = v1.ToLower.Split(",")  '多個關鍵字以逗號隔開，轉小寫比對
-
-            ii = 0
-            line_arr = line.Split(" ")
 
             For ii = 0 To value_arr.Length - 1
                 ' An empty keyword, such as one left by a trailing comma, always counts as found

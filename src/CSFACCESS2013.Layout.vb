@@ -227,7 +227,6 @@ Partial Public Class CSFACCESS2013
 
                 tmp1 = t2.ToLower.Split(",")
                 Dim j As Integer = 0
-                Dim tmp2() As String = tmp.Split(" ")
                 For j = 0 To tmp1.Length - 1
                     ' Each expected item only needs to occur inside the text. An item of "bold"
                     ' matches "semibold".

@@ -10,12 +10,7 @@ Partial Public Class CSFACCESS2013
     Public Function getObject(ByVal sType As Integer, Optional ByVal cell As Integer = 0) As Object
         Dim db As Access.Dao.Database
         Dim ac As Access.Application
-        Dim Arows As String()
-        Dim Aitems As String()
-        Dim lastStr As String = ""
         Dim returnV As Object = Nothing
-        Dim blnFound As Integer
-        Dim tmpResult As String = ""
         If sType = 1 Then
             db = _db1
             ac = _ac1

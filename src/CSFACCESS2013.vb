@@ -342,8 +342,7 @@ Partial Public Class CSFACCESS2013
                         Dim w2 As Object = Me.getObject(2, 0)
                         fRes = Me.Compare12(w2)
                     Case "13"
-                        Dim w2 As Object = Nothing
-                        w2 = Me.getObject(2, 0)
+                        Dim w2 As Object = Me.getObject(2, 0)
                         fRes = Me.Compare13(w2)
                     Case "14"
                         fRes = Me.Compare14()
@@ -383,12 +382,10 @@ Partial Public Class CSFACCESS2013
                     ' This passes the same argument order as case 1, reference first and student
                     ' second.
                     Case "26"
-                        Dim w1 As Object = Nothing
-                        w1 = Me.getObject(2, 0)
+                        Dim w1 As Object = Me.getObject(2, 0)
                         fRes = Me.Compare26(w1)
                     Case "27"
-                        Dim w1 As Object = Nothing
-                        w1 = Me.getObject(2, 0)
+                        Dim w1 As Object = Me.getObject(2, 0)
                         fRes = Me.Compare27(w1)
 
                 End Select

@@ -104,10 +104,9 @@ Partial Public Class CSFEXCEL2013
             If o1.HasPassword = True Then
                 ' The last _StrScore entry is used as the sheet password. If unprotecting throws,
                 ' the Catch logs the error and returns False.
-                o1.unprotect(Convert.ToString(_StrScore(_StrScore.Length - 1)))
+                o1.unprotect(_StrScore(_StrScore.Length - 1))
                 Compare9 = True
                 _Log.WriteLine(num & objectStr & ":=" & get_txt(8, ""))
-                Compare9 = True
                 Exit Function
             End If
             Compare9 = False

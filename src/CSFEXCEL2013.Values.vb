@@ -3,8 +3,7 @@ Imports Microsoft.Office.Interop
 Partial Public Class CSFEXCEL2013
 
     Public Function getCells(ByVal src As String) As Integer
-        Dim s As String = src
-        Dim vSrc() As String = s.Split(":")
+        Dim vSrc() As String = src.Split(":")
         Dim s1 As String
         Dim s2 As String
         Dim res As Integer = 0
@@ -231,7 +230,6 @@ Partial Public Class CSFEXCEL2013
     End Function
     Public Function getStart() As Integer
         Dim res As Integer
-        Dim startChar As Integer = 10
         Dim start As Integer = 9
         Dim vend As Integer = _StrScore.Length - 1
         For i As Integer = start To vend

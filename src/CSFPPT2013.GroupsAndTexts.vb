@@ -95,7 +95,6 @@ Partial Public Class CSFPPT2013
     Public Function getTextObj_from_group(fileIndex As String, sIndex As Integer, sText As String) As Object
         Dim shTmp As Object = Nothing
         Dim i, k As Integer
-        Dim ErrText As String
         Try
             i = 0
             If sIndex > 0 Then
@@ -113,8 +112,7 @@ Partial Public Class CSFPPT2013
                 Next
             End If
         Catch ex As Exception
-            ' The message is kept, but the caller still gets Nothing, the same as for no match.
-            ErrText = ex.Message
+            ' The caller gets Nothing, the same as for no match.
         End Try
         Return shTmp
     End Function

@@ -90,11 +90,8 @@ Partial Public Class CSFPPT2013
             End If
         Catch ex As Exception
             ' An exception is logged, and the function returns False by default.
-            Dim sMsg As String = ex.Message
-            _Log.WriteLine(num & " error =>" & sMsg)
+            _Log.WriteLine(num & " error =>" & ex.Message)
         Finally
-            Dim k As Integer = 0
-            k = objApp_Excel.Workbooks.Count
             ' Closing always takes Workbooks(1) because the collection shrinks after each close.
             ' Passing 0 closes without saving, so graded files are not changed before Excel quits.
             Do While objApp_Excel.Workbooks.Count <> 0

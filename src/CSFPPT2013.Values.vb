@@ -1,15 +1,13 @@
 Imports Microsoft.Office.Interop.PowerPoint
 Partial Public Class CSFPPT2013
-    Public Function getPropertyName(ByVal src As String) As [String]
-        Dim s As String = src
-        Return s
+    Public Function getPropertyName(ByVal src As String) As String
+        Return src
     End Function
     ''' <summary>
     ''' propertyName, num, objType and _Log must be set first. If _Log is Nothing, the exception
     ''' raised in Catch is not handled here.
     ''' </summary>
     Public Function Compare2(ByVal o1 As Object, ByVal o2 As Object, ByVal diss As Double) As Boolean
-        Dim d As Double = diss
         Dim re As Boolean
 
         re = False
@@ -23,7 +21,7 @@ Partial Public Class CSFPPT2013
 
             ' The tolerance is inclusive on both sides, e.g. ss2 = 10 and diss = 0.5 accept ss1
             ' from 9.5 to 10.5. Non-numeric text throws and scores False.
-            If (Convert.ToDouble(ss2) + d >= CDbl(ss1)) And (Convert.ToDouble(ss2) - d <= CDbl(ss1)) Then
+            If (Convert.ToDouble(ss2) + diss >= CDbl(ss1)) And (Convert.ToDouble(ss2) - diss <= CDbl(ss1)) Then
                 re = True
                 _Log.WriteLine(num + objType + "." + propertyName + "=" + ss1 + " ; " + objType + "." + propertyName + "=" + ss2)
             Else

@@ -164,7 +164,7 @@ Partial Public Class CSFPPT2013
     Public Sub execScore()
         Dim l_ret As String, i As Integer
         Dim retBl As Boolean, retDouble As Double
-        Dim ppt1, ppt2, ppt3, ppt4, ppt5 As Object
+        Dim ppt1, ppt2, ppt4, ppt5 As Object
         Dim fileID1 As String
 
         StartPowerPoint12()

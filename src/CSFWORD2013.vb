@@ -393,9 +393,7 @@ Partial Public Class CSFWORD2013
     End Function
 
     Public Function Compare2(ByVal o1 As Object, ByVal o2 As Object, ByVal diss As Double) As Boolean
-        Dim dResult As Double
         Dim dValue1, dValue2 As String
-        dResult = CDbl(diss)
         Compare2 = False
 
         Try
@@ -404,7 +402,7 @@ Partial Public Class CSFWORD2013
 
             ' This passes when the two numbers differ by at most diss. For example, key 12,
             ' candidate 12.4 and diss 0.5 passes, but 12.6 fails.
-            If Convert.ToDouble(dValue2) + dResult >= CDbl(dValue1) And Convert.ToDouble(dValue2) - dResult <= CDbl(dValue1) Then
+            If Convert.ToDouble(dValue2) + diss >= CDbl(dValue1) And Convert.ToDouble(dValue2) - diss <= CDbl(dValue1) Then
                 Compare2 = True
                 'Log Print
                 _Log.WriteLine(num + objType + "." + propertyName + "=" + dValue1 + " ; " + objType + "." + propertyName + "=" + dValue2)
@@ -452,7 +450,6 @@ Partial Public Class CSFWORD2013
         ' takes only a bare member name and cannot pass an argument. Any other property name is
         ' read through CallByName.
         Dim pass As Boolean = False
-        Dim code1, code2 As Integer
 
         Try
             Dim val1 As String = ""
@@ -498,8 +495,6 @@ Partial Public Class CSFWORD2013
             Else
 
                 ' Check Text
-                code1 = val1.Trim.Length
-                code2 = val2.Trim.Length
                 'Log Print
 
                 If val2.Trim = val1.Trim Then
@@ -526,7 +521,6 @@ Partial Public Class CSFWORD2013
     Public Function Compare12(ByVal o1 As Object, ByVal o2 As Object) As Boolean
 
         Dim pass As Boolean = False
-        Dim code1, code2 As Integer
 
         Try
 
@@ -538,8 +532,6 @@ Partial Public Class CSFWORD2013
             val2 = CallByName(o2, propertyName, CallType.Get).ToString
 
             ' Check Text
-            code1 = val1.Trim.Length
-            code2 = val2.Trim.Length
             'Log Print
 
             If String.Compare(val2, val1, False) = 0 Then
@@ -577,8 +569,6 @@ Partial Public Class CSFWORD2013
 
     Public Function Compare15(ByVal o1 As Object, ByVal txt As String, ByVal style_name As String) As Boolean
         Dim b As Boolean = False
-        Dim e As Exception
-        Dim errMsg As String
         Try
 
             ' Find is reached through a Range, so a whole document is replaced by its Content
@@ -588,7 +578,7 @@ Partial Public Class CSFWORD2013
             End If
             ' The style is set before Execute, so only text carrying that style counts. A style
             ' name the document lacks throws and the check is logged as incorrect.
-            o1.find.Style = Convert.ToString(style_name)
+            o1.find.Style = style_name
             o1.Find.Execute(txt)
             If o1.Find.Found Then
                 b = True
@@ -596,8 +586,7 @@ Partial Public Class CSFWORD2013
                 Return b
 
             End If
-        Catch e
-            errMsg = e.ToString
+        Catch
         End Try
         b = False
         _Log.WriteLine(num + objType + " is incorrect:txt=" + txt + ",style=" + style_name)
@@ -746,8 +735,6 @@ Partial Public Class CSFWORD2013
 
         Dim pass As Boolean = False
 
-        Dim tmp_index As Integer = 0
-
         Try
 
             'Get Text
@@ -780,8 +767,6 @@ Partial Public Class CSFWORD2013
     Public Function Compare9(ByVal o1 As Object, ByVal o2 As Object) As Boolean
 
         Dim pass As Boolean = False
-
-        Dim tmp_index As Integer = 0
 
         Try
 
@@ -833,7 +818,7 @@ Partial Public Class CSFWORD2013
             If _tmp_index > Convert.ToInt32(indexes(1)) Then
                 _tmp_index = Convert.ToInt32(indexes(1))
             End If
-            obj = paragraph.Range.Characters(Convert.ToInt32(_tmp_index))
+            obj = paragraph.Range.Characters(_tmp_index)
 
             ' Reaching the upper bound resets the walk and sets _is_end, which tells the caller
             ' the range is finished. For wpa01.docx neither happens here.
@@ -877,9 +862,9 @@ Partial Public Class CSFWORD2013
                 _tmp_index = Convert.ToInt32(indexes(1))
             End If
             If in_table_index > -1 Then
-                obj = tb.tables(in_table_index).Range.cells(Convert.ToInt32(_tmp_index))
+                obj = tb.tables(in_table_index).Range.cells(_tmp_index)
             Else
-                obj = tb.Range.cells(Convert.ToInt32(_tmp_index))
+                obj = tb.Range.cells(_tmp_index)
             End If
 
 
@@ -905,9 +890,7 @@ Partial Public Class CSFWORD2013
         Return obj
     End Function
     Public Function getPropertyName(ByVal src As String) As String
-        Dim tmp As String = src
-
-        Return tmp
+        Return src
     End Function
     Public Sub closeDocuments()
         ' Closing from the highest index down keeps the remaining indexes valid, and nothing is

@@ -86,19 +86,15 @@ Class utility
     End Function
 
     Public Shared Function get_files(ByVal ans As String) As String
-        Dim str As String
         Dim a As New BELVIFEN_rsa.anw
         a.SrcFile = ans
-        str = a.files
-        Return str
+        Return a.files
     End Function
 
     Public Shared Function get_ans(ByVal ans As String) As String
-        Dim str As String
         Dim a As New BELVIFEN_rsa.anw
         a.SrcFile = ans
-        str = a.files
-        Return str
+        Return a.files
     End Function
 
     ''' <summary>
@@ -193,7 +189,7 @@ Class utility
     Public Shared Function get_xml_datatable(ByVal xml_file_name As String) As DataTable
 
         Dim ds As DataSet
-        Dim dt0, dt As DataTable
+        Dim dt0 As DataTable
         dt0 = Nothing
         ds = New DataSet
         ds.ReadXml(xml_file_name & ".xml", XmlReadMode.Auto)
