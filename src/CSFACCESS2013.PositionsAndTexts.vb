@@ -249,15 +249,15 @@ Partial Public Class CSFACCESS2013
         For i = 0 To rpt.controls.count - 1
             Dim t As Integer = getControlType(d(0))
             If rpt.controls(i).controltype = t Then
-                ' Text boxes (109) are matched by value, ignoring spaces and case. Labels (100)
-                ' are matched by caption, which may also carry a trailing colon. With no match,
-                ' the function returns Nothing.
-                If t = 109 Then
+                ' Text boxes are matched by value, ignoring spaces and case. Labels are matched
+                ' by caption, which may also carry a trailing colon. With no match, the function
+                ' returns Nothing.
+                If t = Access.AcControlType.acTextBox Then
                     If Replace(rpt.controls(i).value.tolower, " ", "") = Replace(d(1).ToLower, " ", "") Then
                         obj = rpt.controls(i)
                         Return obj
                     End If
-                ElseIf t = 100 Then
+                ElseIf t = Access.AcControlType.acLabel Then
                     If (rpt.controls(i).caption.tolower = d(1).ToLower) Or (rpt.controls(i).caption.tolower = d(1).ToLower + ":") Then
                         obj = rpt.controls(i)
                         Return obj

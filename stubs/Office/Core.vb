@@ -52,7 +52,7 @@ Namespace Microsoft.Office.Core
             End If
             If element.AncestorsAndSelf("Database").Any() Then
                 If element.Name.LocalName = "QueryDef" Then Return New Interop.Access.Dao.QueryDef(element)
-                If CStr(element.Attribute("ControlType")) = "104" Then Return New Interop.Access.CommandButton(element)
+                If CStr(element.Attribute("ControlType")) = CStr(Interop.Access.AcControlType.acCommandButton) Then Return New Interop.Access.CommandButton(element)
                 Return New Interop.Access.AccessObject(element)
             End If
             If element.AncestorsAndSelf("Presentation").Any() Then
