@@ -121,8 +121,6 @@ Partial Public Class CSFACCESS2013
                     _Log.WriteLine(num & " error =>" & ex.Message)
                     Return False
                 End If
-
-            Finally
             End Try
         Loop
 
@@ -268,8 +266,6 @@ Partial Public Class CSFACCESS2013
         Catch ex As Exception
             _Log.WriteLine(num & " error =>" & ex.Message)
             flag = False
-        Finally
-
         End Try
 
     End Function
@@ -358,15 +354,11 @@ Partial Public Class CSFACCESS2013
                 rs1 = Nothing
             End If
 
-            Do
-                If rs2 IsNot Nothing Then
-                    rs2.Close()
-                    If System.Runtime.InteropServices.Marshal.IsComObject(rs2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs2)
-                    rs2 = Nothing
-                Else
-                    Exit Do
-                End If
-            Loop
+            If rs2 IsNot Nothing Then
+                rs2.Close()
+                If System.Runtime.InteropServices.Marshal.IsComObject(rs2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs2)
+                rs2 = Nothing
+            End If
 
         End Try
 

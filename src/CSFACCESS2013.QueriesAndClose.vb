@@ -13,7 +13,7 @@ Partial Public Class CSFACCESS2013
             ret = False
             ' Lines starting with "error" mark a failed check in the log.
             _Log.WriteLine("error" & num & objName & "，因為找不到" & objSubName)
-            Return False : Exit Function
+            Return False
         End If
         Try
             Dim AryStr() As String
@@ -48,7 +48,7 @@ Partial Public Class CSFACCESS2013
                     ret = False
                     _Log.WriteLine("error" & num & objName & "設定錯誤，因為在" & propertyName & "屬性找不到" & AryStr(i))
                     ' The first missing word ends the check, so the log names only that one.
-                    Return ret : Exit Function
+                    Return ret
                 End If
             Next
             ret = True
@@ -66,7 +66,7 @@ Partial Public Class CSFACCESS2013
         If o2 Is Nothing Then
             ret = False
             _Log.WriteLine("error" & num & objName & "，因為找不到" & objSubName)
-            Return False : Exit Function
+            Return False
         End If
         Dim rs1 As Object = Nothing, rs2 As Object = Nothing
         Try
@@ -149,7 +149,6 @@ Exitfun:
                 _Log.WriteLine(num & " error =>" & ex.Message)
             End If
             ret1 = False
-        Finally
         End Try
         Return ret1
     End Function
@@ -166,14 +165,10 @@ Exitfun:
             _ac1.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveNone)
             _ac2.Quit(Microsoft.Office.Interop.Access.AcQuitOption.acQuitSaveNone)
             If System.Runtime.InteropServices.Marshal.IsComObject(_ac1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac1)
-            While _ac1 IsNot Nothing
-                _ac1 = Nothing
-            End While
+            _ac1 = Nothing
 
             If System.Runtime.InteropServices.Marshal.IsComObject(_ac2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_ac2)
-            While _ac2 IsNot Nothing
-                _ac2 = Nothing
-            End While
+            _ac2 = Nothing
 
             ' Collecting and waiting for finalizers frees leftover COM wrappers, which releases
             ' the file locks so the deletes below can succeed.
@@ -192,7 +187,6 @@ Exitfun:
             End Try
 
         Catch ex As Exception
-        Finally
         End Try
 
     End Sub

@@ -46,12 +46,11 @@ Partial Public Class CSFACCESS2013
                 If Marshal.IsComObject(_rs1) Then Marshal.ReleaseComObject(_rs1)
                 _rs1 = Nothing
             End If
-            ' The loop runs at most once, because _rs2 is set to Nothing inside it.
-            While (_rs2 IsNot Nothing)
+            If _rs2 IsNot Nothing Then
                 _rs2.Close()
                 If Marshal.IsComObject(_rs2) Then Marshal.ReleaseComObject(_rs2)
                 _rs2 = Nothing
-            End While
+            End If
         End Try
         Return flag
     End Function

@@ -81,8 +81,6 @@ Partial Public Class CSFACCESS2013
             Me._Score = 0
             Me._eScore = 0
             Me._outputStr = ""
-            If _ac1 IsNot Nothing Then
-            End If
             If _ScoreHistory IsNot Nothing Then
                 _ScoreHistory = Nothing
             End If

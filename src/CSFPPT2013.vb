@@ -69,8 +69,6 @@ Partial Public Class CSFPPT2013
             _Score = 0
             _eScore = 0
             _outputStr = ""
-            If Not _pt Is Nothing Then
-            End If
             If Not _ScoreHistory Is Nothing Then
                 _ScoreHistory = Nothing
             End If
